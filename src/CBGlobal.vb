@@ -311,7 +311,7 @@ Class CBGlobal
         End Set
     End Property
 
-    Property SavedPlots(ByVal index As Integer) As CBSavedPlot
+    Property Item(ByVal index As Integer) As CBSavedPlot
         Get
             Return mSavedPlots(index)
         End Get

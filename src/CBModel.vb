@@ -388,7 +388,7 @@ Class CBGeoArea
     ''' each node chain as a black line. Indices are looked up in MainFEMAnalyser.Model, so the
     ''' model must be loaded.
     ''' </summary>
-    Public ReadOnly Property Points() As ArrayList
+    Public ReadOnly Property Points() As ArrayList Implements IBObjectType.Points
         Get
             Dim PointList As New ArrayList
             Dim i As Integer
@@ -697,10 +697,13 @@ Partial Class CBMeshElement
             mElementSurfaceArea = Value
         End Set
     End Property
-    Public ReadOnly Property ElementCenter() As System.Drawing.PointF
+    Public Property ElementCenter() As System.Drawing.PointF
         Get
             Return mElementCenter
         End Get
+        Set(ByVal Value As System.Drawing.PointF)
+            mElementCenter = Value
+        End Set
     End Property
     Public ReadOnly Property B_ABS() As Double
         Get
@@ -744,7 +747,7 @@ Partial Class CBMeshElement
             mColor = Value
         End Set
     End Property
-    Public ReadOnly Property Points() As ArrayList
+    Public ReadOnly Property Points() As ArrayList Implements IBObjectType.Points
         Get
             Dim PointList As New ArrayList
             Dim i As Integer
@@ -861,7 +864,7 @@ Class CBLine
     ''' GeoPoints, NodeChain indexes MeshNodes, and FluxLine and MagVector use the PointF endpoints.
     ''' Any other Type yields an empty list.
     ''' </summary>
-    Public ReadOnly Property Points() As ArrayList
+    Public ReadOnly Property Points() As ArrayList Implements IBObjectType.Points
         Get
             'Linerization of the line
             Dim PointList As New ArrayList
@@ -1112,7 +1115,7 @@ Class CBPoint
         End Set
     End Property
 #Region " IBObjectType "
-    Public ReadOnly Property Points() As ArrayList
+    Public ReadOnly Property Points() As ArrayList Implements IBObjectType.Points
         Get
             Dim PointList As New ArrayList
             PointList.Add(Me)

@@ -184,7 +184,7 @@ Class CBSubregion
     ''' area, coloured with that area's colour. Other point types are skipped, and an empty area
     ''' list gives an empty list.
     ''' </summary>
-    Public ReadOnly Property Points() As System.Collections.ArrayList
+    Public ReadOnly Property Points() As System.Collections.ArrayList Implements IBObjectType.Points
         Get
             Dim PointList As New ArrayList
             Dim index As Integer

@@ -181,7 +181,7 @@ Class CBWinding
     ''' Always returns Nothing, so callers going through this property must check for Nothing before
     ''' iterating.
     ''' </summary>
-    Public ReadOnly Property Points() As System.Collections.ArrayList
+    Public ReadOnly Property Points() As System.Collections.ArrayList Implements IBObjectType.Points
         Get
             Return Nothing
         End Get

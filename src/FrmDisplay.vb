@@ -70,17 +70,17 @@ Public Class FrmDisplay
             MainFEMAnalyser.Model.InfoText = ""
 
             'Update The Picture
-            Me.bntClerAll.PerformClick()
+            bntClerAll_Click(Me, Nothing)
 
             'HF Field Plots
             If Not MainFEMAnalyser.Model.MeshElements Is Nothing AndAlso MainFEMAnalyser.Model.MeshElements.Count > 1 Then
-                ' bntClerAll has just set every button to Standard. Each PerformClick flips its
+                ' bntClerAll has just set every button to Standard. Each Button_Click flips its
                 ' button, so B-field and flux lines end up Flat (shown).
-                Me.btnBfield.PerformClick()
-                Me.btnFlux.PerformClick()
+                Button_Click(Me.btnBfield, Nothing)
+                Button_Click(Me.btnFlux, Nothing)
             Else
                 ' A model with one mesh element or none gets only node chains.
-                Me.btnNodeChains.PerformClick()
+                Button_Click(Me.btnNodeChains, Nothing)
             End If
 
             Form1_Activated(Me, Nothing)
@@ -101,14 +101,13 @@ Public Class FrmDisplay
         ' Must be set before ReadNewFile, because ReadNewFile copies isCentered into
         ' Model.CenterFixed.
         MainFEMAnalyser.isCentered = Centerfixed
-        ReadNewFile(Filename)
 
         museGDI = Not UseOPENGL
         ' This call is required by the Windows Form Designer.
         InitializeComponent()
 
         ' Add new Information
-        Me.Icon = My.Resources.SmartFEM
+        Me.Icon = My.Resources.FEMModelAnalyzer.SmartFEM
 
         If Not museGDI Then
             OurView1.Location = New Point(150, 24)
@@ -142,6 +141,7 @@ Public Class FrmDisplay
         End If
         ' Overrides the designer value of 140.
         Me.SplitContainer1.SplitterDistance = 150
+        ReadNewFile(Filename)
 
         ' Hides buttons that do not apply to the requested plot type. OnlyMesh also hides the
         ' settings items and shows just the mesh.
@@ -645,7 +645,7 @@ Public Class FrmDisplay
                 ' Only the first Flat button of each kind fills the editor boxes, and buttons are
                 ' visited in FlowLayoutPanel order. With BField and Losses both on, the min/max
                 ' boxes edit the BField legend.
-                If CType(ctrl, Button).FlatStyle = FlatStyle.Flat And MyButtonNumber = PlotTypes.FluxLines And FluxPlot = False Then
+                If CType(ctrl, Button).FlatStyle = FlatStyle.Flat And MyButtonNumber = PlotTypes.Flux_Lines And FluxPlot = False Then
                     FluxPlot = True
                     CType(Me.mstxtFluxLines, System.Windows.Forms.ToolStripControlHost).Text = MainFEMAnalyser.Model.FluxLinesNumber
                 End If
@@ -655,15 +655,15 @@ Public Class FrmDisplay
                     CType(Me.mstxtMagVector, System.Windows.Forms.ToolStripControlHost).Text = MainFEMAnalyser.Model.MagVectorLength
                 End If
 
-                If BoundaryPlot = False And CType(ctrl, Button).FlatStyle = FlatStyle.Flat And (MyButtonNumber = PlotTypes.BField Or MyButtonNumber = PlotTypes.VektorPotential Or MyButtonNumber = PlotTypes.Demag Or MyButtonNumber = PlotTypes.Losses Or MyButtonNumber = PlotTypes.Permeability Or MyButtonNumber = PlotTypes.Sources Or MyButtonNumber = PlotTypes.Remanence Or MyButtonNumber = PlotTypes.MaggPolarization) Then
+                If BoundaryPlot = False And CType(ctrl, Button).FlatStyle = FlatStyle.Flat And (MyButtonNumber = PlotTypes.Bfield_ABS Or MyButtonNumber = PlotTypes.Vector_Potential Or MyButtonNumber = PlotTypes.Demagnetization Or MyButtonNumber = PlotTypes.Losses Or MyButtonNumber = PlotTypes.Permeability Or MyButtonNumber = PlotTypes.Sources Or MyButtonNumber = PlotTypes.Remanence Or MyButtonNumber = PlotTypes.MagPolarization) Then
                     BoundaryPlot = True
 
                     Select Case MyButtonNumber
-                        Case PlotTypes.FluxLines
+                        Case PlotTypes.Flux_Lines
                             legendtype = LegendTypes.FluxLines
-                        Case PlotTypes.BField
+                        Case PlotTypes.Bfield_ABS
                             legendtype = LegendTypes.Bfield
-                        Case PlotTypes.Demag
+                        Case PlotTypes.Demagnetization
                             legendtype = LegendTypes.H
                         Case PlotTypes.Losses
                             legendtype = LegendTypes.P
@@ -673,7 +673,7 @@ Public Class FrmDisplay
                             legendtype = LegendTypes.I_Souren
                         Case PlotTypes.Remanence
                             legendtype = LegendTypes.Br
-                        Case PlotTypes.MaggPolarization
+                        Case PlotTypes.MagPolarization
                             legendtype = LegendTypes.J
                     End Select
 

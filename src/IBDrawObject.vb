@@ -28,6 +28,9 @@ Friend Interface IBDrawObject
     ''' <summary>List with objects to be drawn</summary>
     ReadOnly Property DrawObjects() As ArrayList
 
+    ''' <summary>Objects of one plot entry, with their colours set</summary>
+    ReadOnly Property ObjectToDraw(ByVal ObjectIndex As Integer, ByVal ObjectType As String, ByVal Plotindex As Integer) As ArrayList
+
     ''' <summary>
     ''' Indexed by value index, like LegendMin, LegendMax and LegendNsplits.
     ''' </summary>

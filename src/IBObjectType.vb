@@ -14,4 +14,7 @@ Friend Interface IBObjectType
     ''' <summary>Color of Point</summary>
     Property Color() As System.Drawing.Color
 
+    ''' <summary>Points of the object</summary>
+    ReadOnly Property Points() As ArrayList
+
 End Interface

@@ -23,6 +23,20 @@ Friend Enum PlotTypes
 End Enum
 
 ''' <summary>
+''' Value indices of the legend ranges in CBGlobal, one per field plot.
+''' </summary>
+Friend Enum LegendTypes
+    FluxLines = 1
+    Bfield = 2
+    H = 5
+    P = 6
+    Permeability = 7
+    I_Souren = 8
+    Br = 9
+    J = 10
+End Enum
+
+''' <summary>
 ''' Fill is 0, so an unset field of this type means Fill.
 ''' </summary>
 Friend Enum PolygonFill

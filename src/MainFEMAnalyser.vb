@@ -20,6 +20,18 @@ Friend Module MainFEMAnalyser
     Public Savedplots(999) As CBSavedPlot
     Public isCentered As Boolean
 
+    Public Sub Main(ByVal args() As String)
+        Acc = 1000000.0
+        FEMVersion = My.Application.Info.Version.ToString
+        ReleaseDate = #12/15/2026#
+        objErrorTrace = New ErrorTrace("FEMModelAnalyzer")
+        AddHandler Application.ThreadException, AddressOf objErrorTrace.CatchError
+        AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf objErrorTrace.CatchError
+        formDisplay = New FrmDisplay(If(args.Length > 0, args(0), ""), False, False, enumFieldPlotType.Normal, "", "")
+        Application.Run(formDisplay)
+        ExitProgram()
+    End Sub
+
     Public Sub GetMemorySize()
         Dim prog As Process
         Dim MWS As Long = 0
