@@ -142,6 +142,10 @@ Public Class FrmDisplay
         ' Overrides the designer value of 140.
         Me.SplitContainer1.SplitterDistance = 150
         ReadNewFile(Filename)
+        If Not MainFEMAnalyser.Model Is Nothing Then
+            MainFEMAnalyser.Model.InfoText = InfoText
+            MainFEMAnalyser.Model.RelevantValue = RelevantValue
+        End If
 
         ' Hides buttons that do not apply to the requested plot type. OnlyMesh also hides the
         ' settings items and shows just the mesh.
@@ -659,7 +663,7 @@ Public Class FrmDisplay
                     BoundaryPlot = True
 
                     Select Case MyButtonNumber
-                        Case PlotTypes.Flux_Lines
+                        Case PlotTypes.Vector_Potential
                             legendtype = LegendTypes.FluxLines
                         Case PlotTypes.Bfield_ABS
                             legendtype = LegendTypes.Bfield

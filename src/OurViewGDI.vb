@@ -611,6 +611,16 @@ Friend Class OurViewGDI
         mPan = False
         MyBase.OnMouseLeave(e)
     End Sub
+    Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
+        ' The left button starts a drag that OnMouseMove turns into a shift of the view.
+        If e.Button = MouseButtons.Left Then
+            mPanstart = New PointF(e.X, e.Y)
+            mPanTrans = New PointF(mTransX, mTransY)
+            mPan = True
+            Me.Cursor = Cursors.SizeAll
+        End If
+        MyBase.OnMouseDown(e)
+    End Sub
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
         mPan = False
         Me.Cursor = Cursors.Default

@@ -17,4 +17,14 @@ Friend Module TestHelpers
         Application.DoEvents()
         Return form
     End Function
+
+    ''' <summary>Calls a control's protected On... event method, as a real input event would.</summary>
+    Friend Sub Fire(ByVal target As Object, ByVal method As String, ByVal args As EventArgs)
+        target.GetType().GetMethod(method, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic, Nothing, {args.GetType()}, Nothing).Invoke(target, {args})
+    End Sub
+
+    Friend Sub PressEnter(ByVal box As ToolStripTextBox, ByVal text As String)
+        box.Text = text
+        Fire(box, "OnKeyPress", New KeyPressEventArgs(Chr(Keys.Return)))
+    End Sub
 End Module

@@ -1,0 +1,22 @@
+Public Class ViewTests
+    <Fact>
+    Public Sub WheelZoomsAboutTheCursorAndDragPans()
+        Using form = StartForm(DataFile("sample.i7"))
+            Dim view = form.OurView2
+            Fire(view, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 100, 100, 120))
+            Assert.Equal(1, view.ZoomFactor)
+            Fire(view, "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 100, 100, 0))
+            Fire(view, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 100, 80, 120))
+            Assert.Equal(2, view.ZoomFactor)
+            Assert.Equal(100.0F, view.TransX)
+            Assert.Equal(80.0F, view.TransY)
+            Fire(view, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 100, 100, 0))
+            Fire(view, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 130, 90, 0))
+            Assert.Equal(70.0F, view.TransX)
+            Assert.Equal(90.0F, view.TransY)
+            Fire(view, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 130, 90, 0))
+            Fire(view, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 200, 200, 0))
+            Assert.Equal(70.0F, view.TransX)
+        End Using
+    End Sub
+End Class
