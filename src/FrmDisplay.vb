@@ -546,10 +546,11 @@ Public Class FrmDisplay
         Dim tmpImage As Image
         tmpImage = Get_Picture()
         If Not tmpImage Is Nothing Then
-            ' Clipboard errors are ignored, and the bitmap is disposed in both cases.
+            ' Clipboard errors are ignored, and the bitmap is disposed in both cases. The clipboard
+            ' gets its own copy, since Mono keeps the object it is handed rather than a copy.
             Try
                 Clipboard.Clear()
-                Clipboard.SetImage(tmpImage)
+                Clipboard.SetImage(New Bitmap(tmpImage))
             Catch ex As Exception
 
             End Try

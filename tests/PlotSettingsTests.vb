@@ -22,4 +22,41 @@ Public Class PlotSettingsTests
             form.cmsLegend.Close()
         End Using
     End Sub
+
+    <Fact>
+    Public Sub FluxLineCountAndVectorLengthTakeNumbersOnly()
+        Using form = StartForm(DataFile("sample.i7"))
+            Dim model = MainFEMAnalyser.Model
+            form.btnSources.PerformClick()
+            form.cmsLegend.Show(form.OurView2, New Point(10, 10))
+            Assert.True(form.msFluxLines.Visible)
+            Assert.True(form.msMagVector.Visible)
+            Assert.Equal("20", form.mstxtFluxLines.Text)
+            PressEnter(form.mstxtFluxLines, "10")
+            Assert.Equal(10, model.FluxLinesNumber)
+            Assert.True(PlotOf(PlotTypes.Flux_Lines).ShowPlot)
+            PressEnter(form.mstxtFluxLines, "many")
+            Assert.Equal(10, model.FluxLinesNumber)
+            Assert.Equal("10", form.mstxtFluxLines.Text)
+            PressEnter(form.mstxtMagVector, "50")
+            Assert.Equal(50.0, model.MagVectorLength)
+            PressEnter(form.mstxtMagVector, "long")
+            Assert.Equal(50.0, model.MagVectorLength)
+            ' A non-number in a legend box leaves the legend as it was.
+            PressEnter(form.txtMinValue, "low")
+            Assert.Equal(0.0, model.LegendMin(LegendTypes.Bfield))
+            Assert.Equal(2.0, model.LegendMax(LegendTypes.Bfield))
+            form.cmsLegend.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SettingsMenuStaysClosedWithoutAFieldOrFluxPlot()
+        Using form = StartForm(DataFile("sample.i7"))
+            form.bntClerAll.PerformClick()
+            form.btnMesh.PerformClick()
+            form.cmsLegend.Show(form.OurView2, New Point(10, 10))
+            Assert.False(form.cmsLegend.Visible)
+        End Using
+    End Sub
 End Class

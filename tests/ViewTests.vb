@@ -17,6 +17,14 @@ Public Class ViewTests
             Fire(view, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 130, 90, 0))
             Fire(view, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 200, 200, 0))
             Assert.Equal(70.0F, view.TransX)
+            ' + and - zoom about the last cursor position like the wheel.
+            Fire(view, "OnKeyPress", New KeyPressEventArgs("+"c))
+            Assert.Equal(3, view.ZoomFactor)
+            Fire(view, "OnKeyPress", New KeyPressEventArgs("-"c))
+            Fire(view, "OnKeyPress", New KeyPressEventArgs("-"c))
+            Assert.Equal(1, view.ZoomFactor)
+            Assert.Equal(0.0F, view.TransX)
+            Assert.Equal(0.0F, view.TransY)
         End Using
     End Sub
 End Class
