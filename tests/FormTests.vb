@@ -77,10 +77,11 @@ Public Class FormTests
             form.bntClerAll.PerformClick()
             form.ShowAxisToolStripMenuItem.PerformClick()
             Assert.True(form.OurView2.ShowAxis)
-            Assert.True(CountPixels(form, New Rectangle(0, 0, form.OurView2.Width, form.OurView2.Height), Function(c) c.ToArgb = Color.Red.ToArgb) > 0)
+            Dim redPixels = Function() CountPixels(form, New Rectangle(Point.Empty, form.OurView2.Size), Function(c) c.ToArgb = Color.Red.ToArgb)
+            Assert.True(redPixels() > 0)
             form.ShowAxisToolStripMenuItem.PerformClick()
             Assert.False(form.OurView2.ShowAxis)
-            Assert.Equal(0, CountPixels(form, New Rectangle(0, 0, form.OurView2.Width, form.OurView2.Height), Function(c) c.ToArgb = Color.Red.ToArgb))
+            Assert.Equal(0, redPixels())
         End Using
     End Sub
 

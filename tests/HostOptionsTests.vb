@@ -22,10 +22,11 @@ Public Class HostOptionsTests
 
             ' The info text is drawn at the top left of the view.
             form.bntClerAll.PerformClick()
-            Assert.True(CountPixels(form, New Rectangle(0, 0, 100, 20), Function(c) c.GetBrightness < 0.5) > 0)
+            Dim darkPixelsTopLeft = Function() CountPixels(form, New Rectangle(0, 0, 100, 20), Function(c) c.GetBrightness < 0.5)
+            Assert.True(darkPixelsTopLeft() > 0)
             MainFEMAnalyser.Model.InfoText = ""
             form.OurView2.RefreshControl()
-            Assert.Equal(0, CountPixels(form, New Rectangle(0, 0, 100, 20), Function(c) c.GetBrightness < 0.5))
+            Assert.Equal(0, darkPixelsTopLeft())
         End Using
     End Sub
 

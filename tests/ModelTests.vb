@@ -54,8 +54,8 @@ Public Class ModelTests
         Assert.True(plot.ShowPlot)
         Dim level = (model.ValueMin(LegendTypes.FluxLines) + model.ValueMax(LegendTypes.FluxLines)) / 2
         Dim checkedPoints = 0
+        Dim drawn = model.DrawObjects.IndexOf(plot)
         For Each index As Integer In plot.PlotObjectIndex
-            Dim drawn = model.DrawObjects.IndexOf(plot)
             For Each line As IBObjectType In CType(model, IBDrawObject).ObjectToDraw(index, "FluxLine", drawn)
                 For Each p As CBPoint In line.Points
                     If p.X <= 31.25 Then

@@ -1,9 +1,8 @@
 Public Class ReaderTests
     <Fact>
     Public Sub BinaryAndAsciiFormatsGiveTheSameModel()
-        MainFEMAnalyser.Acc = 1000000.0
-        Dim binary As CBGlobal = New CBFEMAGReader(DataFile("sample.i7")).GlobalData
-        Dim ascii As CBGlobal = New CBFEMAGReader(DataFile("sample.i7a")).GlobalData
+        Dim binary = LoadModel("sample.i7")
+        Dim ascii = LoadModel("sample.i7a")
         For Each model In {binary, ascii}
             ' Entry 0 of each list is a placeholder, so the counts are one above the model's.
             Assert.Equal(17, model.MeshNodes.Count)
