@@ -257,7 +257,7 @@ Public Class FrmDisplay
             If mTextToStatusBar <> "" Then
                 Me.lblMeshElements.Text = mTextToStatusBar & "    Mesh Size = " & MainFEMAnalyser.Model.MeshElements.Count - 1 & " el"
             Else
-                Me.lblMeshElements.Text = "Mesh Size = " & MainFEMAnalyser.Model.MeshElements.Count & " el"
+                Me.lblMeshElements.Text = "Mesh Size = " & MainFEMAnalyser.Model.MeshElements.Count - 1 & " el"
             End If
 
         Else
@@ -276,7 +276,7 @@ Public Class FrmDisplay
         End If
 
         If Not MainFEMAnalyser.Model Is Nothing AndAlso Not MainFEMAnalyser.Model.MeshElements Is Nothing AndAlso MainFEMAnalyser.Model.MeshElements.Count > 0 Then
-            Me.lblMeshElements.Text = "Mesh Size = " & MainFEMAnalyser.Model.MeshElements.Count & " el"
+            Me.lblMeshElements.Text = "Mesh Size = " & MainFEMAnalyser.Model.MeshElements.Count - 1 & " el"
         End If
     End Sub
 

@@ -7,7 +7,7 @@ Public Class StartTests
             Assert.Equal(FlatStyle.Flat, form.btnFlux.FlatStyle)
             Assert.Equal(New Object() {PlotTypes.Bfield_ABS, PlotTypes.Flux_Lines}, MainFEMAnalyser.Model.AssignButton().ToArray)
             Assert.Equal("FEMAG Model Analyzer - " & DataFile("sample.i7"), form.Text)
-            Assert.StartsWith("Mesh Size = ", form.lblMeshElements.Text)
+            Assert.Equal("Mesh Size = 12 el", form.lblMeshElements.Text)
         End Using
     End Sub
 
