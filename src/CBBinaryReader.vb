@@ -25,7 +25,7 @@ Friend Class CBBinaryReader
     ''' </summary>
     Public Sub New(ByVal filename As String)
         If filename <> "" Then
-            mFileName = System.IO.Path.GetDirectoryName(filename) & System.IO.Path.DirectorySeparatorChar & System.IO.Path.GetFileNameWithoutExtension(filename)
+            mFileName = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(filename), System.IO.Path.GetFileNameWithoutExtension(filename))
         Else
             mFileName = ""
         End If

@@ -101,10 +101,8 @@ Friend Class CBBinaryWritter
 
     Private Sub WriteA7ToFile()
 
-        ' The whole path is upper-cased, and every ".I7" anywhere in it becomes ".A7", not only
-        ' the extension. If the name contains neither extension, both saves go to the same path
-        ' and the I7 save overwrites this one.
-        Dim newfilename As String = Me.mfilename.ToUpper.Replace(".i7".ToUpper, ".a7".ToUpper)
+        ' Only the extension is replaced, so a name without one still gets its own .a7 file.
+        Dim newfilename As String = System.IO.Path.ChangeExtension(Me.mfilename, ".a7")
 
         ' With append False, an existing file is overwritten.
         My.Computer.FileSystem.WriteAllBytes(newfilename, Me.ma7file, False)
@@ -115,7 +113,7 @@ Friend Class CBBinaryWritter
 
     Private Sub WriteI7ToFile()
 
-        Dim newfilename As String = Me.mfilename.ToUpper.Replace(".a7".ToUpper, ".i7".ToUpper)
+        Dim newfilename As String = System.IO.Path.ChangeExtension(Me.mfilename, ".i7")
 
         My.Computer.FileSystem.WriteAllBytes(newfilename, Me.mi7file, False)
 

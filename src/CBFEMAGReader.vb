@@ -740,7 +740,7 @@ Friend Class CBFEMAGReader
 
         Dim Filename As String
         mFemagData = Nothing
-        Filename = System.IO.Path.GetDirectoryName(mFileName) & "\" & System.IO.Path.GetFileNameWithoutExtension(mFileName) & ".a7a"
+        Filename = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(mFileName), System.IO.Path.GetFileNameWithoutExtension(mFileName) & ".a7a")
 
         If CBASCIIReader.ReadFile(Filename, mFemagData) Then
             Dim i7aIndex As Integer = 0
@@ -820,7 +820,9 @@ Friend Class CBFEMAGReader
 
                         mGlobal.Parameters.ipict(Index) = Convert.ToInt32(row.Substring((ipict - 1) * Int10, Int10))
                         ipict = ipict + 1
-                        If ipict = 9 Then
+                        ' A full row moves on to the next one only while values remain, so i
+                        ' stays on the last picture row and Next reaches the row after it.
+                        If ipict = 9 And ReadNext Then
                             ipictnext = ipictnext + 1
                             ipict = 1
                         End If

@@ -27,7 +27,7 @@ Class CBFunction
             Case 10
                 Return System.Drawing.Color.FromArgb(128, 0, 0)
             Case 11
-                Return System.Drawing.Color.FromArgb(0, 0, 128)
+                Return System.Drawing.Color.FromArgb(0, 128, 0)
             Case 12
                 Return System.Drawing.Color.FromArgb(128, 128, 0)
             Case 13

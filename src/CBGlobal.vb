@@ -508,7 +508,7 @@ Class CBGlobal
                 ' Array.Sort reorders PointCoord together with Angle.
                 If IPOnLine >= 2 Then
                     ReDim Angle(IPOnLine)
-                    Dim p As System.Drawing.PointF = New System.Drawing.PointF(XallQP(1), XallQP(1))
+                    Dim p As System.Drawing.PointF = New System.Drawing.PointF(XallQP(1), YallQP(1))
                     For y = 1 To IPOnLine
                         Angle(y) = CBFunction.AnglePoints(p, PointCoord(y))
                     Next
@@ -1622,7 +1622,7 @@ Class CBGlobal
             Val(j) = CType(mMeshNodes(nodenum), CBPoint).V_Re
         Next
 
-        GeoAreaIndex = CType(mMeshElements(elNum), CBMeshElement).GeoAreaNum
+        GeoAreaIndex = Math.Abs(CType(mMeshElements(elNum), CBMeshElement).GeoAreaNum)
         depth = CType(mGeoAreas(GeoAreaIndex), CBGeoArea).Length
 
         'we need to use at least two equations to do independent calculation of the constant and
@@ -1758,9 +1758,9 @@ Class CBGlobal
         X1 = (dphix * c(1, 1)) + (dphiy * c(1, 2))
         Y1 = (dphix * c(2, 1)) + (dphiy * c(2, 2))
         'tentative fix
-        k = CType(mMeshElements(elNum), CBMeshElement).GeoAreaNum
-        ' The element's geo area number indexes mGeoAreas directly here. A Length of zero makes Bx
-        ' and By infinite or NaN, and only NaN is replaced by zero below.
+        k = Math.Abs(CType(mMeshElements(elNum), CBMeshElement).GeoAreaNum)
+        ' The absolute value of the element's geo area number indexes mGeoAreas. A Length of zero
+        ' makes Bx and By infinite or NaN, and only NaN is replaced by zero below.
         depth = CType(mGeoAreas(k), CBGeoArea).Length
         Bx = (Y1 / depth) * 1000
         By = (-1 * X1 / depth) * 1000
@@ -2720,7 +2720,7 @@ Class CBGlobal
             If LosseS Then
                 ' RelevantValue goes into the header as is. When unassigned it prints
                 ' Double.MinValue.
-                sb.Append(Chr(9) & String.Format("Pdens[W/kg] on {0} rpm", RelevantValue) & Chr(9) & Chr(13) & Chr(10))
+                sb.Append(Chr(9) & String.Format("Pdens[W/kg] on {0} rpm", RelevantValue))
             End If
 
 
@@ -2728,7 +2728,7 @@ Class CBGlobal
             Dim Nmesh As Integer = MeshElements.Count
             For i = 1 To Nmesh - 1
                 etmp = CType(MeshElements(i), CBMeshElement)
-                Dim GeoAreaIndex As Integer = etmp.GeoAreaNum
+                Dim GeoAreaIndex As Integer = Math.Abs(etmp.GeoAreaNum)
                 SubregionIndex = CType(GeoAreas(GeoAreaIndex), CBGeoArea).Subregion
                 SubregionName = ""
                 ' Subregion 0 is written as Air.

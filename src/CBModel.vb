@@ -414,6 +414,7 @@ Class CBGeoArea
                 ' lookup.
                 NodeChainIndex = Math.Abs(TempNodeChainIndex)
                 TempLine = New CBLine(MainFEMAnalyser.Model.NodeChains.Item(NodeChainIndex))
+                TempLine.Type = "NodeChain"
                 TempLine.Color = Drawing.Color.Black
                 PointList.Add(TempLine)
                 TempLine = Nothing

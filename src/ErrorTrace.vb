@@ -35,7 +35,7 @@ Friend Class ErrorTrace
             bFlag = False
 
             ' The first attempt uses no number. Each failed create retries with suffix 1, 2, ...,
-            ' and the loop ends only when a file could be created.
+            ' and the loop ends when a file could be created or after ten failures.
             Do
                 Try
                     m_errorFile = File.CreateText(mErrorFileName)
@@ -50,10 +50,12 @@ Friend Class ErrorTrace
                     mErrorFileName = System.IO.Path.GetTempPath & "\" & sApplication & "LogFile" & sNum & ".txt"
                 End Try
 
-            Loop Until bFlag = True
+            Loop Until bFlag = True Or iInc = 10
 
         Catch exE As Exception
         End Try
+        ' Without a log file there is nothing to listen to, and the log stays off.
+        If m_errorFile Is Nothing Then Exit Sub
 
         ' Trace.Listeners is shared by the whole process, so every Trace call from any class also
         ' goes to this file.

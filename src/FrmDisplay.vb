@@ -167,8 +167,10 @@ Public Class FrmDisplay
             Me.msLoadSettings.Visible = False
             Me.msSaveSettings.Visible = False
 
-            MainFEMAnalyser.Model.Clear_all_Plots()
-            MainFEMAnalyser.Model.DrawThisPlot(PlotTypes.Mesh, True)
+            If Not MainFEMAnalyser.Model Is Nothing Then
+                MainFEMAnalyser.Model.Clear_all_Plots()
+                MainFEMAnalyser.Model.DrawThisPlot(PlotTypes.Mesh, True)
+            End If
 
         ElseIf mFieldPlotType = enumFieldPlotType.Losses Then
             Me.btnDeMag.Visible = False

@@ -369,7 +369,7 @@ Public Module MathNew
 
             Call Gaussian_Elimination_Method_Iteration(ValueA, yinverse, xneu, Niter)
             For j = 1 To N
-                x(j) = x(j) - xneu(j)
+                x(j) = x(j) + xneu(j)
             Next j
         End If
     End Sub

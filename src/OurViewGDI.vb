@@ -199,7 +199,8 @@ Friend Class OurViewGDI
                                 pn = New Pen(LGBrush, mPen.Width / ZoomFactor)
                                 GraphicsScreen.FillPolygon(LGBrush, p)
                                 GraphicsScreen.DrawPolygon(pn, p)
-                                LGBrush = Nothing
+                                pn.Dispose()
+                                LGBrush.Dispose()
                             Else 'Draw only lines of polygon ="wireframe"
                                 GraphicsScreen.DrawLines(pn, p)
                             End If
@@ -338,9 +339,10 @@ Friend Class OurViewGDI
             Links = 3
             For n = 0 To TextList.Count - 1
                 uh = uh + (g.MeasureString(TextList.Item(n), mfont).Height / 2 + 6)
-                g.DrawString(TextList.Item(n), mfont, New SolidBrush(Color.Black), Links, uh)
+                g.DrawString(TextList.Item(n), mfont, Brushes.Black, Links, uh)
             Next n
         End If
+        mfont.Dispose()
     End Sub
     Private Sub DrawLegend(ByVal plotIndex As Integer, ByRef g As Graphics)
         Dim mfont As Font
@@ -497,6 +499,7 @@ Friend Class OurViewGDI
     Protected Overrides Sub OnSizeChanged(ByVal e As System.EventArgs)
         ' A new size needs a new buffer and a new scaling.
         If mbackbuffer IsNot Nothing Then
+            mbackbuffer.Dispose()
             mbackbuffer = Nothing
         End If
         'scaling to model data
@@ -601,6 +604,7 @@ Friend Class OurViewGDI
             OnMouseMove(e)
             MyBase.OnMouseWheel(e)
             If Not mbackbuffer Is Nothing Then
+                mbackbuffer.Dispose()
                 mbackbuffer = Nothing
             End If
             Me.Invalidate()
@@ -638,6 +642,7 @@ Friend Class OurViewGDI
     End Sub
     Protected Overrides Sub OnMouseMove(ByVal e As System.Windows.Forms.MouseEventArgs)
         If mPan Then
+            If mbackbuffer IsNot Nothing Then mbackbuffer.Dispose()
             mbackbuffer = Nothing
             mTransX = mPanTrans.X + mPanstart.X - e.X
             mTransY = mPanTrans.Y + mPanstart.Y - e.Y
@@ -661,6 +666,7 @@ Friend Class OurViewGDI
         End Get
         Set(ByVal Value As Boolean)
             mShowAxis = Value
+            If mbackbuffer IsNot Nothing Then mbackbuffer.Dispose()
             mbackbuffer = Nothing
             Me.Invalidate()
         End Set

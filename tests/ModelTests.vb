@@ -31,6 +31,27 @@ Public Class ModelTests
         Assert.Equal(1024.0, model.ValueMax(LegendTypes.Permeability))
         Assert.Equal(-4.0, model.ValueMin(LegendTypes.I_Souren))
         Assert.Equal(0.0, model.ValueMax(LegendTypes.I_Souren))
+        ' An element whose area number carries a sign takes its depth from the same area.
+        Dim folder = NewFolder()
+        Dim rows = File.ReadAllLines(DataFile("sample.i7a"))
+        rows(122) = rows(122).Substring(0, 20) & "        -3" & rows(122).Substring(30)
+        File.WriteAllLines(Path.Combine(folder, "signed.i7a"), rows)
+        Dim signed = New CBFEMAGReader(Path.Combine(folder, "signed.i7a")).GlobalData
+        MainFEMAnalyser.Model = signed
+        signed.Calculate_Inductances()
+        Assert.Equal(-3, Element(signed, 12).GeoAreaNum)
+        Assert.Equal(Element(model, 12).B_ABS, Element(signed, 12).B_ABS, 6)
+        Directory.Delete(folder, True)
+    End Sub
+
+    <Fact>
+    Public Sub SolverRefinesItsFirstSolution()
+        ' The tiny first pivot loses x(1) in the first elimination, so a refinement pass runs.
+        Dim a(2, 2), x(2) As Double
+        a(1, 1) = 1.0E-20 : a(1, 2) = 1 : a(2, 1) = 1 : a(2, 2) = 1
+        MathNew.Gaussian_Elimination_Method_Iteration(a, {0, 1, 2}, x, 0)
+        Assert.Equal(1.0, x(1), 9)
+        Assert.Equal(1.0, x(2), 9)
     End Sub
 
     <Fact>

@@ -45,12 +45,16 @@ Public Class ReaderTests
         Assert.Equal(New Object() {1}, CType(model.SubRegions(1), CBSubregion).GeoAreas.ToArray)
         Assert.Equal("Iron", CType(model.SubRegions(1), CBSubregion).Name.Trim)
         Assert.Equal("Wdg1", CType(model.Windings(1), CBWinding).Name.Trim)
+        ' An area's own points end with its node chains, whose ends are mesh nodes.
+        Dim chain = CType(model.NodeChains(Math.Abs(CInt(iron.NodeChains(0)))), CBLine)
+        Dim chainEnds = CType(iron.Points(iron.MeshElements.Count), CBLine).Points
+        Assert.Same(model.MeshNodes(chain.StartPoint), chainEnds(0))
+        Assert.Same(model.MeshNodes(chain.EndPoint), chainEnds(1))
     End Sub
 
     <Fact>
     Public Sub MissingCompanionFiles()
-        Dim folder = Path.Combine(Path.GetTempPath(), "femreader" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(folder)
+        Dim folder = NewFolder()
         File.Copy(DataFile("sample.i7"), Path.Combine(folder, "lone.i7"))
         File.Copy(DataFile("sample.i7a"), Path.Combine(folder, "lone.i7a"))
         MainFEMAnalyser.Acc = 1000000.0
@@ -64,6 +68,36 @@ Public Class ReaderTests
         Assert.Equal(17, ascii.MeshNodes.Count)
         Assert.Equal(0, ascii.Parameters.Version)
         Directory.Delete(folder, True)
+    End Sub
+
+    <Fact>
+    Public Sub NamesFromTheWorkingFolderAndAFullLastPictureRow()
+        Dim folder = NewFolder()
+        For Each name In {"sample.i7", "sample.a7", "sample.i7a"}
+            File.Copy(DataFile(name), Path.Combine(folder, name))
+        Next
+        ' Fifteen pictures and the background fill two rows of eight; the row after them follows.
+        Dim rows = File.ReadAllLines(DataFile("sample.a7a")).ToList
+        rows(5) = "        15"
+        rows.RemoveAt(8)
+        rows(8) = "  5.0000000E+01         2         7 T"
+        File.WriteAllLines(Path.Combine(folder, "sample.a7a"), rows)
+        Dim current = Environment.CurrentDirectory
+        Try
+            Environment.CurrentDirectory = folder
+            MainFEMAnalyser.Acc = 1000000.0
+            Assert.True(New CBFEMAGReader("sample.i7").GlobalData.ASCIIFileDone)
+            Dim settings = New CBFEMAGReader("sample.i7a").GlobalData.Parameters
+            Assert.Equal(760, settings.Version)
+            Assert.Equal(50.0, settings.elomega)
+            Assert.Equal(2, settings.ndf)
+            Assert.Equal(7, settings.NEQNS_VP)
+            Assert.True(settings.vel_flag)
+            Assert.Equal(20, settings.IH)
+        Finally
+            Environment.CurrentDirectory = current
+            Directory.Delete(folder, True)
+        End Try
     End Sub
 
     <Fact>

@@ -39,15 +39,18 @@ Public Class StartTests
 
     <Fact>
     Public Sub ExitClosesTheWindowAndTheErrorLog()
+        Dim form = StartForm(DataFile("sample.i7"))
         Diagnostics.Trace.Listeners.Clear()
         Dim trace As New ErrorTrace("FEMModelAnalyzerExitTest")
-        Dim form = StartForm(DataFile("sample.i7"))
         form.mnuFileExit.PerformClick()
         Assert.True(form.IsDisposed)
         trace.Dispose()
         Dim log = File.ReadAllText(Path.GetTempPath() & "FEMModelAnalyzerExitTestLogFile.txt")
         Assert.Contains("Application Version: 1.0.0.0", log)
         Assert.Contains("Application: FEMModelAnalyzerExitTest ended", log)
+        ' A log that cannot be created leaves the log off rather than retrying for ever.
+        Dim missingFolder = Path.Combine("missing" & Guid.NewGuid().ToString("N"), "x")
+        Assert.True(Threading.Tasks.Task.Run(Sub() Call New ErrorTrace(missingFolder).Dispose()).Wait(10000))
     End Sub
 
     <Fact>

@@ -23,6 +23,12 @@ Friend Module TestHelpers
         Return form
     End Function
 
+    Friend Function NewFolder() As String
+        Dim folder = Path.Combine(Path.GetTempPath(), "femtest" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
     Friend Function LoadModel(ByVal name As String) As CBGlobal
         MainFEMAnalyser.Acc = 1000000.0
         MainFEMAnalyser.Model = New CBFEMAGReader(DataFile(name)).GlobalData
