@@ -315,7 +315,6 @@ Friend Class CBFEMAGReader
         Dim i As Integer
         Dim Point1 As Integer
         Dim Point2 As Integer
-        Dim Index As Integer
         Dim Number As Integer
         For i = 1 To Me.tmpReader.FemagI7Data.NNodeChains
             Point2 = Me.tmpReader.FemagI7Data.NDCHN_Start(i)
@@ -342,7 +341,6 @@ Friend Class CBFEMAGReader
 
         k = 1
         Dim Tot_ElemCount As Integer
-        Dim ELEMENT_Color As Integer
         Dim ELEMENT_Type As Integer
         Dim ELEMENT_Area As Integer
         Dim ELEMENT_ReluctX As Double
@@ -970,17 +968,13 @@ Friend Class CBFEMAGReader
     End Function
 
     Private Sub L02_GeoPoints(ByRef StartIndex As Integer)
-        Dim i As Integer
         Dim Index As Integer = StartIndex
         Dim row As String
         Dim IndexTotal As Integer = Index + mGlobal.Variables.NGeoPoints
         Dim j As Integer = 1
         Dim x, y As Double
-        Dim Point1 As Integer
-        Dim Point2 As Integer
         While Index < IndexTotal
             row = CStr(mFemagData(Index))
-            Dim rw As String = row.Substring(5, Dbl15)
             x = Math.Round(FormatString(row.Substring(5, Dbl15)) * mScaleFactor, 13)
             y = Math.Round(FormatString(row.Substring(20, Dbl15)) * mScaleFactor, 13)
 
@@ -998,7 +992,6 @@ Friend Class CBFEMAGReader
         While Index < IndexTotal
             row = CStr(mFemagData(Index))
 
-            Dim rw As String = row.Substring(5, Int10)
             Dim Point1 As Integer = CInt(FormatString(row.Substring(5, Int10)))
             Dim Point2 As Integer = CInt(FormatString(row.Substring(15, row.Length - 15)))
 
@@ -1010,7 +1003,6 @@ Friend Class CBFEMAGReader
     End Sub
 
     Private Sub L04_MeshNodes(ByRef StartIndex As Integer)
-        Dim i As Integer
         Dim Index As Integer = StartIndex
         Dim row As String
         Dim IndexTotal As Integer
@@ -1111,7 +1103,6 @@ Friend Class CBFEMAGReader
         Dim Index As Integer = StartIndex
         Dim row As String
         Dim IndexTotal As Integer = Index + mGlobal.Variables.NNodeChains
-        Dim j As Integer = 0
         Dim Point1 As Integer
         Dim Point2 As Integer
         Dim ROWS As Integer
@@ -1120,7 +1111,6 @@ Friend Class CBFEMAGReader
             row = CStr(mFemagData(Index))
             If row <> "" Then
 
-                Dim rw As String = row.Substring(15, Int10)
                 ROWS = Index - StartIndex + 1
                 Point2 = CInt(FormatString(row.Substring(5, Int10)))
                 Point1 = CInt(FormatString(row.Substring(15, Int10)))
@@ -1149,7 +1139,6 @@ Friend Class CBFEMAGReader
 
         j = 1
         Dim Tot_ElemCount As Integer
-        Dim ELEMENT_Color As Integer
         Dim ELEMENT_Type As Integer
         Dim ELEMENT_Area As Integer
         Dim ELEMENT_ReluctX As Double
@@ -1230,7 +1219,6 @@ Friend Class CBFEMAGReader
         Dim Index As Integer = StartIndex
         Dim IndexTotal As Integer = Index + (mGlobal.Variables.NGeoAreas * 2)
         Dim row As String
-        Dim i As Integer
         Dim j As Integer
 
         Dim VELnextNodeChain() As Integer = New Integer(Me.mGlobal.Variables.NGeoAreas) {}
@@ -1376,8 +1364,6 @@ Friend Class CBFEMAGReader
         Dim Index As Integer = StartIndex
         Dim IndexTotal As Integer = Index + mGlobal.Variables.NSubregions * 4
         Dim row As String
-        Dim i As Integer
-        Dim k As Integer
         Dim j As Integer
 
         Dim VELnextSubregiono() As Integer = New Integer(Me.mGlobal.Variables.NSubregions) {}
@@ -1480,7 +1466,6 @@ Friend Class CBFEMAGReader
         Dim Index As Integer = StartIndex
         Dim IndexTotal As Integer = Index + mGlobal.Variables.NWB * 4
         Dim row As String
-        Dim i As Integer
         Dim k As Integer
         Dim j As Integer
 

@@ -150,7 +150,6 @@ Class CBGlobal
     Function BFieldShowed() As Boolean
         'purpose find the menus that have to be checked
         Dim i As Integer
-        Dim ListMenuItems As New ArrayList
         For i = 0 To mDrawObjects.Count - 1
             If CType(mDrawObjects(i), IBPlot).ShowPlot And CType(mDrawObjects(i), IBPlot).TypeOfPlot = PlotTypes.Bfield_ABS Then Return True
         Next
@@ -160,7 +159,6 @@ Class CBGlobal
     Function DemagnetizationShowed() As Boolean
         'purpose find the menus that have to be checked
         Dim i As Integer
-        Dim ListMenuItems As New ArrayList
         For i = 0 To mDrawObjects.Count - 1
             If CType(mDrawObjects(i), IBPlot).ShowPlot And CType(mDrawObjects(i), IBPlot).TypeOfPlot = PlotTypes.Demagnetization Then Return True
         Next
@@ -170,7 +168,6 @@ Class CBGlobal
     Function LossesShowed() As Boolean
         'purpose find the menus that have to be checked
         Dim i As Integer
-        Dim ListMenuItems As New ArrayList
         For i = 0 To mDrawObjects.Count - 1
             If CType(mDrawObjects(i), IBPlot).ShowPlot And CType(mDrawObjects(i), IBPlot).TypeOfPlot = PlotTypes.Losses Then Return True
         Next
@@ -180,7 +177,6 @@ Class CBGlobal
     Function SourcesShowed() As Boolean
         'purpose find the menus that have to be checked
         Dim i As Integer
-        Dim ListMenuItems As New ArrayList
         For i = 0 To mDrawObjects.Count - 1
             If CType(mDrawObjects(i), IBPlot).ShowPlot And CType(mDrawObjects(i), IBPlot).TypeOfPlot = PlotTypes.Sources Then Return True
         Next
@@ -190,7 +186,6 @@ Class CBGlobal
     Function PermeabilityShowed() As Boolean
         'purpose find the menus that have to be checked
         Dim i As Integer
-        Dim ListMenuItems As New ArrayList
         For i = 0 To mDrawObjects.Count - 1
             If CType(mDrawObjects(i), IBPlot).ShowPlot And CType(mDrawObjects(i), IBPlot).TypeOfPlot = PlotTypes.Permeability Then Return True
         Next
@@ -200,7 +195,6 @@ Class CBGlobal
     Function RemanenceShowed() As Boolean
         'purpose find the menus that have to be checked
         Dim i As Integer
-        Dim ListMenuItems As New ArrayList
         For i = 0 To mDrawObjects.Count - 1
             If CType(mDrawObjects(i), IBPlot).ShowPlot And CType(mDrawObjects(i), IBPlot).TypeOfPlot = PlotTypes.Remanence Then Return True
         Next
@@ -210,7 +204,6 @@ Class CBGlobal
     Function MagPolarizationShowed() As Boolean
         'purpose find the menus that have to be checked
         Dim i As Integer
-        Dim ListMenuItems As New ArrayList
         For i = 0 To mDrawObjects.Count - 1
             If CType(mDrawObjects(i), IBPlot).ShowPlot And CType(mDrawObjects(i), IBPlot).TypeOfPlot = PlotTypes.MagPolarization Then Return True
         Next
@@ -421,10 +414,8 @@ Class CBGlobal
         Dim i As Integer
         Dim y As Integer
         Dim ELinesCrosse As Boolean
-        Dim l As Integer
         Dim Qelement As CBMeshElement
         Dim MNOfEl As List(Of Integer)  'Mesh nodes of the element
-        Dim NumPoints As Integer
         Dim MaxV As Double
         Dim MinV As Double
         Dim PointAll() As Double
@@ -438,7 +429,6 @@ Class CBGlobal
         Dim Delta As Double
         Dim IPOnLine As Integer
         Dim PointCoord() As System.Drawing.PointF
-        Dim FirstIndex As Integer
         Dim NextIndex As Integer
         Dim CenterPoint As PointF
         Dim Angle() As Double
@@ -633,7 +623,6 @@ Class CBGlobal
     ''' </summary>
     Function AddMeshNode(ByVal ElPointer As Integer, ByVal Rad As Double, ByVal Angle As Double, ByVal BoundCond As Integer, ByVal PerNode As Integer, ByVal SVPointer As Integer, ByVal XCoord As Double, ByVal YCoord As Double, ByVal VRe As Double, ByVal VIm As Double) As Integer
         Dim Item As New CBPoint(XCoord, YCoord)
-        Dim mesh As Integer
 
         Item.ElPointer = ElPointer
         Item.Rad = Rad
@@ -958,14 +947,13 @@ Class CBGlobal
         Dim det As Double
         Dim XLJ As Double, YLJ As Double
         Dim DeltaL As Double = 1
-        Dim j As Integer, j1 As Integer
+        Dim j As Integer
         Dim N As Integer = 0
         Dim nodenum As Integer
         Dim NodeOfEl As List(Of Integer)
         Dim Nnods As Integer
         Dim xpoint() As Double
         Dim Ypoint() As Double
-        Dim XL1 As Double
         Dim XL2 As Double
         Dim XL3 As Double
         Dim XL4 As Double
@@ -1037,7 +1025,7 @@ Class CBGlobal
     Sub Calculate_Inductances()
         'This subroutine calculates Bx and By for every mesh element
         'Use the formula described in Volume 12, page 258
-        Dim i As Integer, j As Integer, k As Integer, m As Integer
+        Dim i As Integer, k As Integer, m As Integer
         Dim sum As Double
         Dim Brad As Double
         Dim Bphi As Double
@@ -1376,7 +1364,6 @@ Class CBGlobal
             Dim x3 As Double = MathNew.CDouble(x(2) - x(1))
             Dim F1 As Double = MathNew.CDouble(Val(2) - Val(1))
             Dim F2 As Double = MathNew.CDouble(Val(3) - Val(1))
-            Dim F32 As Double = MathNew.CDouble(Val(3) - Val(2))
             Dim dEL As Double = MathNew.CDouble(depth * (y21 * x3 + y3 * x23))
             C = MathNew.CDouble((x23 * F1 + x3 * F2) / dEL)
             B = -1 * MathNew.CDouble((-y21 * F1 + y3 * F2) / dEL)
@@ -1459,7 +1446,6 @@ Class CBGlobal
         Dim i As Integer
         Dim j As Integer
         Dim MeshElement As Integer
-        Dim Center As Double
 
         Dim CPointList As New List(Of Integer)
         Dim CoordList As List(Of CPoint) = New List(Of CPoint)
@@ -1594,9 +1580,6 @@ Class CBGlobal
         'Transforming global coordinates (XG,YG) into local ones (XL,YL)
         'starts from the first node of the element with coordinates (Xintial, Yinitial)=(0,0)  and continue
         'local node coordinates point elements (Xpoint, Ypoint) still global; point local transferred (Xpoint,Ypoint)
-        Dim Xinitial As Double = 0
-        Dim Yinitial As Double = 0
-        Dim B(2, 2) As Double
         Dim depth As Double
         Dim j As Integer
         Dim Nn2 As Integer
@@ -1674,8 +1657,6 @@ Class CBGlobal
         'Transforming global coordinates (XG,YG) into local ones (XL,YL)
         'starts from the first node of the element with coordinates (Xintial, Yinitial)=(0,0)  and continue
         'local node coordinates point elements (Xpoint, Ypoint) still global; point local transferred (Xpoint,Ypoint)
-        Dim Xinitial As Double = 0
-        Dim Yinitial As Double = 0
         Dim D0 As Double
         Dim B(2, 2) As Double
         Dim j As Integer
@@ -1685,9 +1666,6 @@ Class CBGlobal
         Dim depth As Double
         Dim X1 As Double = 0
         Dim Y1 As Double = 0
-        Dim dot As Double = 0
-        Dim multdet As Double = 0
-        Dim multveces As Double = 0
         Dim SumE As Double = 0
         Dim NodeOfEl As List(Of Integer)
         Dim Nn2 As Integer
@@ -1702,9 +1680,6 @@ Class CBGlobal
         Dim dphiy As Double = 0
         Dim dphiz As Double = 0
         Dim Disca As Double()
-        Dim ORX As Double = 0
-        Dim ORY As Double = 0
-        Dim ORZ As Double = 0
 
         NodeOfEl = CType(mMeshElements(elNum), CBMeshElement).MeshNodes
         Nn2 = NodeOfEl.Count
@@ -2671,17 +2646,12 @@ Class CBGlobal
     ''' and CStr, so they use the current culture's decimal separator.
     ''' </summary>
     Function GetData() As String
-        Dim HeadLine As String
         Dim iPlotIndex As Integer
         Dim PlotType As PlotTypes
         Dim LosseS As Boolean          'TRUE IF THIS EXITS
         Dim i As Integer
-        Dim pointer As Integer
         Dim NodeOfMesh As List(Of Integer)
         Dim iNode As CBPoint
-        Dim r As Double
-        Dim cx As Single
-        Dim cy As Double
         Dim arraystr As String 'for ease in the ASCii save will keep an array with the nodes
         Dim SubregionIndex As Integer
         Dim SubregionName As String

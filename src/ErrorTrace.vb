@@ -96,9 +96,7 @@ Friend Class ErrorTrace
         ' Both paths close Trace and exit. If the detailed dialog itself throws, the plain Fatal
         ' Error box is shown, and Finally still closes and exits.
         Try
-            Dim dr As DialogResult = DialogResult.Abort
-
-            dr = ShowThreadExceptionDialog(eException)
+            ShowThreadExceptionDialog(eException)
 
             ' Trace.Close flushes and closes the listeners, so the log is complete before the
             ' application exits.
@@ -107,7 +105,7 @@ Friend Class ErrorTrace
 
         Catch
             Try
-                Dim dr As DialogResult = MessageBox.Show(("Fatal Error"), "Fatal Error", MessageBoxButtons.OK, MessageBoxIcon.Stop)
+                MessageBox.Show("Fatal Error", "Fatal Error", MessageBoxButtons.OK, MessageBoxIcon.Stop)
             Finally
                 Trace.Close()
                 Application.Exit()
@@ -143,18 +141,16 @@ Friend Class ErrorTrace
         End If
 
         Try
-            Dim dr As DialogResult = DialogResult.Abort
-
             ' When exObject was not an Exception, eException is Nothing. The dialog then throws on
             ' ex.Message, and the Catch shows the plain Fatal Error box.
-            dr = ShowThreadExceptionDialog(eException)
+            ShowThreadExceptionDialog(eException)
 
             Trace.Close()
             Application.Exit()
 
         Catch
             Try
-                Dim dr As DialogResult = MessageBox.Show(("Fatal Error"), "Fatal Error", MessageBoxButtons.OK, MessageBoxIcon.Stop)
+                MessageBox.Show("Fatal Error", "Fatal Error", MessageBoxButtons.OK, MessageBoxIcon.Stop)
             Finally
                 Trace.Close()
                 Application.Exit()

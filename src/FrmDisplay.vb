@@ -59,7 +59,6 @@ Public Class FrmDisplay
 
             Dim freader As New CBFEMAGReader(filename)
 
-            MainFEMAnalyser.Model = New CBGlobal
             MainFEMAnalyser.Model = freader.GlobalData
             ' Reattaches the saved plots collected above to the model just read.
             MainFEMAnalyser.Model.SavedPlots = MainFEMAnalyser.Savedplots
@@ -190,7 +189,6 @@ Public Class FrmDisplay
 
     Private Sub MDISmartFEM_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles MyBase.DragDrop
 
-        Dim strReturnValue() As String = e.Data.GetData(DataFormats.FileDrop)
         Dim strInDir As String
 
         strInDir = ""

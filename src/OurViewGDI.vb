@@ -88,7 +88,6 @@ Friend Class OurViewGDI
 
     Public Sub MakeDisplayList(ByVal Plotnumber As Integer, ByRef g As Graphics)
         Dim i, z, DisplayList As Integer
-        Dim n As Integer = 0
         If mDrawingObject.DrawObjects IsNot Nothing Then
             Dim plot As IBPlot
             Dim PlotObjectIndex, PlotObjectType As ArrayList
@@ -333,7 +332,6 @@ Friend Class OurViewGDI
         Dim mfont As Font = New Font("Arial", 10, FontStyle.Regular, GraphicsUnit.Point)
         Textbuffer = ""
         If ShowInfo AndAlso TextList.Count > 0 Then
-            Dim h As Single = g.MeasureString(TextList.Item(0), mfont).Height
             Dim Links, uh As Single
             uh = -10
             Links = 3
@@ -347,7 +345,6 @@ Friend Class OurViewGDI
     Private Sub DrawLegend(ByVal plotIndex As Integer, ByRef g As Graphics)
         Dim mfont As Font
         Dim countLegend As Integer = 10
-        Dim Tmax, Tmin As Double
         Dim values(countLegend) As Double
         Dim SValues(countLegend) As String
         Dim Tmaxbuffer As Double = 3
@@ -355,10 +352,6 @@ Friend Class OurViewGDI
         Dim ValueText As String
         mfont = New Font("Arial", 12, FontStyle.Regular, GraphicsUnit.Point)
         Dim ShowLegend As Boolean = False
-        Dim brush As SolidBrush
-        Dim pn, pn2 As Pen
-        Dim p As PointF
-        Dim valueIndex As Integer
         Dim plot As IBPlot = DirectCast(mDrawingObject.DrawObjects(plotIndex), IBPlot)
         ValueText = ""
         'Read the data, to develop
@@ -514,7 +507,7 @@ Friend Class OurViewGDI
         Dim TopY As Double = 1000
         Dim BottomX As Double = -1000
         Dim BottomY As Double = -1000
-        Dim Zwischen1, Ratio As Double
+        Dim Ratio As Double
         If mDrawingObject IsNot Nothing Then
             Dim radius As Single
             Dim centerX, centerY As Single
@@ -749,8 +742,6 @@ Friend Class OurViewGDI
     End Sub
 
     Private Sub Drawing_Arcs(ByVal mGraphic As Graphics)
-        Dim plin As New Pen(Color.Black, 1 / ZoomFactor)
-        Dim rx, ry As Single
         If mRatioX = 0 AndAlso mRatioY = 0 AndAlso mOffsetX = 0 AndAlso mOffsetY = 0 Then
         End If
 
