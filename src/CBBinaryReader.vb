@@ -921,8 +921,8 @@ Friend Class CBBinaryReader
             Dim chBuf(1) As Byte
             chBuf(0) = indexBuf(i)
             chBuf(1) = 0
-            Dim sgl As Char = BitConverter.ToChar(chBuf, 0)
-            readstr &= sgl
+            Dim character As Char = BitConverter.ToChar(chBuf, 0)
+            readstr &= character
         Next
 
         startindex += lenght

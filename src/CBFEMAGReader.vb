@@ -510,8 +510,8 @@ Friend Class CBFEMAGReader
         AGeoAreaToNodeChain_Pointer = Nothing
 
         'GEOAREAS TO MESHELEMENTS
-        AGeoAreaToNodeChain_Data = New Integer(Me.mGlobal.Variables.NGeoAreasToMeshElements) {}
-        AGeoAreaToNodeChain_Pointer = New Integer(Me.mGlobal.Variables.NGeoAreasToMeshElements) {}
+        AGeoAreaToMeshElement_Data = New Integer(Me.mGlobal.Variables.NGeoAreasToMeshElements) {}
+        AGeoAreaToMeshElement_Pointer = New Integer(Me.mGlobal.Variables.NGeoAreasToMeshElements) {}
         k = 1
         Dim SE_MeshElement As Integer
         Dim SE_MeshElementNextPointer As Integer
@@ -520,8 +520,8 @@ Friend Class CBFEMAGReader
             SE_MeshElement = Me.tmpReader.FemagI7Data.SE_MeshElement(i)
             SE_MeshElementNextPointer = Me.tmpReader.FemagI7Data.SE_MeshElementNextPointer(i)
 
-            AGeoAreaToNodeChain_Data(k) = SE_MeshElement
-            AGeoAreaToNodeChain_Pointer(k) = SE_MeshElementNextPointer
+            AGeoAreaToMeshElement_Data(k) = SE_MeshElement
+            AGeoAreaToMeshElement_Pointer(k) = SE_MeshElementNextPointer
             k = k + 1
         Next i
         Dim NewMeshElement As Integer
@@ -533,20 +533,20 @@ Friend Class CBFEMAGReader
 
             While VelAct > 0
                 Steps += 1
-                CheckLink(VelAct, Steps, AGeoAreaToNodeChain_Data)
+                CheckLink(VelAct, Steps, AGeoAreaToMeshElement_Data)
 
                 l = VelAct
-                NewMeshElement = AGeoAreaToNodeChain_Data(l)
-                VelAct = AGeoAreaToNodeChain_Pointer(l)
+                NewMeshElement = AGeoAreaToMeshElement_Data(l)
+                VelAct = AGeoAreaToMeshElement_Pointer(l)
 
                 Me.mGlobal.AddMeshElementToGeoArea(j, NewMeshElement)
 
             End While
         Next j
-        Me.mGlobal.Variables.AGeoAreaToMeshElement_Data = AGeoAreaToNodeChain_Data
-        Me.mGlobal.Variables.AGeoAreaToMeshElement_Pointer = AGeoAreaToNodeChain_Pointer
-        AGeoAreaToNodeChain_Data = Nothing
-        AGeoAreaToNodeChain_Pointer = Nothing
+        Me.mGlobal.Variables.AGeoAreaToMeshElement_Data = AGeoAreaToMeshElement_Data
+        Me.mGlobal.Variables.AGeoAreaToMeshElement_Pointer = AGeoAreaToMeshElement_Pointer
+        AGeoAreaToMeshElement_Data = Nothing
+        AGeoAreaToMeshElement_Pointer = Nothing
         VELnextElement = Nothing
         VELnextNodeChain = Nothing
 
@@ -1319,16 +1319,16 @@ Friend Class CBFEMAGReader
 
         'GEOAREAS TO MESHELEMENTS
         IndexTotal = Index + mGlobal.Variables.NGeoAreasToMeshElements
-        AGeoAreaToNodeChain_Data = New Integer(Me.mGlobal.Variables.NGeoAreasToMeshElements) {}
-        AGeoAreaToNodeChain_Pointer = New Integer(Me.mGlobal.Variables.NGeoAreasToMeshElements) {}
+        AGeoAreaToMeshElement_Data = New Integer(Me.mGlobal.Variables.NGeoAreasToMeshElements) {}
+        AGeoAreaToMeshElement_Pointer = New Integer(Me.mGlobal.Variables.NGeoAreasToMeshElements) {}
         j = 1
         While Index < IndexTotal
             row = CStr(mFemagData(Index))
             Dim SE_MeshElement As Integer = CInt(FormatString(row.Substring(0, Int10)))
             Dim SE_MeshElementNextPointer As Integer = CInt(FormatString(row.Substring(10, Int10)))
 
-            AGeoAreaToNodeChain_Data(j) = SE_MeshElement
-            AGeoAreaToNodeChain_Pointer(j) = SE_MeshElementNextPointer
+            AGeoAreaToMeshElement_Data(j) = SE_MeshElement
+            AGeoAreaToMeshElement_Pointer(j) = SE_MeshElementNextPointer
             j += 1
             Index += 1
         End While
@@ -1341,20 +1341,20 @@ Friend Class CBFEMAGReader
 
             While VelAct > 0
                 Steps += 1
-                CheckLink(VelAct, Steps, AGeoAreaToNodeChain_Data)
+                CheckLink(VelAct, Steps, AGeoAreaToMeshElement_Data)
 
                 l = VelAct
-                NewMeshElement = AGeoAreaToNodeChain_Data(l)
-                VelAct = AGeoAreaToNodeChain_Pointer(l)
+                NewMeshElement = AGeoAreaToMeshElement_Data(l)
+                VelAct = AGeoAreaToMeshElement_Pointer(l)
 
                 Me.mGlobal.AddMeshElementToGeoArea(j, NewMeshElement)
 
             End While
         Next j
-        Me.mGlobal.Variables.AGeoAreaToMeshElement_Data = AGeoAreaToNodeChain_Data
-        Me.mGlobal.Variables.AGeoAreaToMeshElement_Pointer = AGeoAreaToNodeChain_Pointer
-        AGeoAreaToNodeChain_Data = Nothing
-        AGeoAreaToNodeChain_Pointer = Nothing
+        Me.mGlobal.Variables.AGeoAreaToMeshElement_Data = AGeoAreaToMeshElement_Data
+        Me.mGlobal.Variables.AGeoAreaToMeshElement_Pointer = AGeoAreaToMeshElement_Pointer
+        AGeoAreaToMeshElement_Data = Nothing
+        AGeoAreaToMeshElement_Pointer = Nothing
         VELnextElement = Nothing
         VELnextNodeChain = Nothing
         StartIndex = Index

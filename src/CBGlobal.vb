@@ -432,7 +432,7 @@ Class CBGlobal
         Dim NextIndex As Integer
         Dim CenterPoint As PointF
         Dim Angle() As Double
-        Dim y1 As CBLine
+        Dim FluxLineSegment As CBLine
 
         For i = 1 To mMeshElements.Count - 1
             Qelement = CType(mMeshElements(i), CBMeshElement)
@@ -509,11 +509,11 @@ Class CBGlobal
                         ' PointCoord has IPOnLine + 1 entries, so this joins each point to the
                         ' next and gives IPOnLine - 1 segments, e.g. one segment for two
                         ' crossings.
-                        y1 = New CBLine(PointCoord(y), PointCoord(y + 1))
-                        y1.Type = "FluxLine"
-                        If VPOfLine < 0 Then y1.Color = Color.Black Else y1.Color = Color.Black
-                        mFluxLines.Add(y1)
-                        y1 = Nothing
+                        FluxLineSegment = New CBLine(PointCoord(y), PointCoord(y + 1))
+                        FluxLineSegment.Type = "FluxLine"
+                        If VPOfLine < 0 Then FluxLineSegment.Color = Color.Black Else FluxLineSegment.Color = Color.Black
+                        mFluxLines.Add(FluxLineSegment)
+                        FluxLineSegment = Nothing
                     Next
                 End If
             End If
@@ -936,7 +936,7 @@ Class CBGlobal
     ''' local derivatives. It then forms the residual and the 2x2 Jacobian and solves for the
     ''' correction.
     ''' </summary>
-    Private Sub CooTransferLocalToGlobal(ByVal elNum As Integer, ByVal XG As Double, ByVal YG As Double, ByRef XL As Double, ByRef YL As Double)
+    Private Sub CooTransferGlobalToLocal(ByVal elNum As Integer, ByVal XG As Double, ByVal YG As Double, ByRef XL As Double, ByRef YL As Double)
         'Transforming global coordinates (XG,YG) into local ones(XL,YL)
         'starts from the first node of the element with coordinates (Xintial, Yinitial)=(0,0)  and continue
         'local node coordinates point elements (Xpoint, Ypoint) still global; point local transferred (Xpoint,Ypoint)
@@ -954,9 +954,9 @@ Class CBGlobal
         Dim Nnods As Integer
         Dim xpoint() As Double
         Dim Ypoint() As Double
-        Dim XL2 As Double
-        Dim XL3 As Double
-        Dim XL4 As Double
+        Dim ShapeDerivXi As Double
+        Dim ShapeDerivEta As Double
+        Dim ShapeValue As Double
 
         NodeOfEl = CType(mMeshElements(elNum), CBMeshElement).MeshNodes
         Nnods = NodeOfEl.Count
@@ -980,22 +980,22 @@ Class CBGlobal
                 ' Only 3- and 4-node elements are handled. For any other count the sums stay zero,
                 ' the determinant test ends the loop on the first pass, and (0, 0) is returned.
                 If Nnods = 3 Then
-                    XL4 = CBFunction.Triangle(j, Xinitial, Yinitial, 1)
-                    XL2 = CBFunction.Triangle(j, Xinitial, Yinitial, 2)
-                    XL3 = CBFunction.Triangle(j, Xinitial, Yinitial, 3)
+                    ShapeValue = CBFunction.Triangle(j, Xinitial, Yinitial, 1)
+                    ShapeDerivXi = CBFunction.Triangle(j, Xinitial, Yinitial, 2)
+                    ShapeDerivEta = CBFunction.Triangle(j, Xinitial, Yinitial, 3)
                 ElseIf Nnods = 4 Then
-                    XL4 = CBFunction.Square(j, Xinitial, Yinitial, 1)
-                    XL2 = CBFunction.Square(j, Xinitial, Yinitial, 2)
-                    XL3 = CBFunction.Square(j, Xinitial, Yinitial, 3)
+                    ShapeValue = CBFunction.Square(j, Xinitial, Yinitial, 1)
+                    ShapeDerivXi = CBFunction.Square(j, Xinitial, Yinitial, 2)
+                    ShapeDerivEta = CBFunction.Square(j, Xinitial, Yinitial, 3)
                 End If
                 ' XGJ and YGJ start at -XG and -YG, so after this loop they hold the residual
                 ' between the mapped point and the target.
-                XGJ = XGJ + xpoint(j) * XL4
-                YGJ = YGJ + Ypoint(j) * XL4
-                a11 = a11 + xpoint(j) * XL2
-                a12 = a12 + xpoint(j) * XL3
-                a21 = a21 + Ypoint(j) * XL2
-                a22 = a22 + Ypoint(j) * XL3
+                XGJ = XGJ + xpoint(j) * ShapeValue
+                YGJ = YGJ + Ypoint(j) * ShapeValue
+                a11 = a11 + xpoint(j) * ShapeDerivXi
+                a12 = a12 + xpoint(j) * ShapeDerivEta
+                a21 = a21 + Ypoint(j) * ShapeDerivXi
+                a22 = a22 + Ypoint(j) * ShapeDerivEta
             Next
             N = N + 1
             det = a11 * a22 - a12 * a21
@@ -1661,7 +1661,7 @@ Class CBGlobal
         Dim B(2, 2) As Double
         Dim j As Integer
         Dim k As Integer
-        Dim Qnum As Integer
+        Dim nodenum As Integer
         Dim DepthLocal As Integer
         Dim depth As Double
         Dim X1 As Double = 0
@@ -1669,57 +1669,57 @@ Class CBGlobal
         Dim SumE As Double = 0
         Dim NodeOfEl As List(Of Integer)
         Dim Nn2 As Integer
-        Dim xp1 As Double()
+        Dim x As Double()
         Dim Y As Double()
         Dim Val As Double()
-        Dim Aox1 As Double()
+        Dim ShapeDerivXi As Double()
         Dim XL As Double = 0
         Dim YL As Double = 0
-        Dim XL0 As Double()
+        Dim ShapeDerivEta As Double()
         Dim dphix As Double = 0
         Dim dphiy As Double = 0
         Dim dphiz As Double = 0
-        Dim Disca As Double()
+        Dim ShapeValue As Double()
 
         NodeOfEl = CType(mMeshElements(elNum), CBMeshElement).MeshNodes
         Nn2 = NodeOfEl.Count
-        ReDim xp1(Nn2), Y(Nn2), Disca(Nn2), Aox1(Nn2), XL0(Nn2), Val(Nn2)
+        ReDim x(Nn2), Y(Nn2), ShapeValue(Nn2), ShapeDerivXi(Nn2), ShapeDerivEta(Nn2), Val(Nn2)
         ' The local coordinates must be known before the shape functions are evaluated below. They
         ' come back rounded to six decimals.
-        CooTransferLocalToGlobal(elNum, XG, YG, XL, YL)
+        CooTransferGlobalToLocal(elNum, XG, YG, XL, YL)
 
         If Nn2 = 3 Then
             DepthLocal = 10
         End If
 
         For j = 1 To Nn2
-            Qnum = NodeOfEl(j - 1)
-            xp1(j) = CType(mMeshNodes(Qnum), CBPoint).X
-            Y(j) = CType(mMeshNodes(Qnum), CBPoint).Y
-            Val(j) = CType(mMeshNodes(Qnum), CBPoint).V_Re
+            nodenum = NodeOfEl(j - 1)
+            x(j) = CType(mMeshNodes(nodenum), CBPoint).X
+            Y(j) = CType(mMeshNodes(nodenum), CBPoint).Y
+            Val(j) = CType(mMeshNodes(nodenum), CBPoint).V_Re
 
-            If Nn2 = 3 Then      'replace function triangle NEW NEW NEW
-                Disca(j) = CBFunction.Triangle(j, XL, YL, 1)
-                Aox1(j) = CBFunction.Triangle(j, XL, YL, 2)
-                XL0(j) = CBFunction.Triangle(j, XL, YL, 3)
+            If Nn2 = 3 Then
+                ShapeValue(j) = CBFunction.Triangle(j, XL, YL, 1)
+                ShapeDerivXi(j) = CBFunction.Triangle(j, XL, YL, 2)
+                ShapeDerivEta(j) = CBFunction.Triangle(j, XL, YL, 3)
             ElseIf Nn2 = 4 Then
-                Disca(j) = CBFunction.Square(j, XL, YL, 1)
-                Aox1(j) = CBFunction.Square(j, XL, YL, 2)
-                XL0(j) = CBFunction.Square(j, XL, YL, 3)
+                ShapeValue(j) = CBFunction.Square(j, XL, YL, 1)
+                ShapeDerivXi(j) = CBFunction.Square(j, XL, YL, 2)
+                ShapeDerivEta(j) = CBFunction.Square(j, XL, YL, 3)
             End If
         Next
         ' B(1,1) and B(1,2) hold dx and dy along the first local direction, and B(2,1) and B(2,2)
         ' along the second. So [dphix, dphiy] = B * [dV/dx, dV/dy].
         For j = 1 To Nn2
-            B(1, 1) = B(1, 1) + (xp1(j) * Aox1(j))
-            B(2, 1) = B(2, 1) + (xp1(j) * XL0(j))
-            B(1, 2) = B(1, 2) + (Y(j) * Aox1(j))
-            B(2, 2) = B(2, 2) + (Y(j) * XL0(j))
-            SumE = SumE + (xp1(j) * Disca(j))
+            B(1, 1) = B(1, 1) + (x(j) * ShapeDerivXi(j))
+            B(2, 1) = B(2, 1) + (x(j) * ShapeDerivEta(j))
+            B(1, 2) = B(1, 2) + (Y(j) * ShapeDerivXi(j))
+            B(2, 2) = B(2, 2) + (Y(j) * ShapeDerivEta(j))
+            SumE = SumE + (x(j) * ShapeValue(j))
         Next
 
         For j = 1 To Nn2
-            dphix = dphix + (Val(j) * Aox1(j)) : dphiy = dphiy + (Val(j) * XL0(j)) : dphiz = dphiz + (Val(j) * Disca(j))
+            dphix = dphix + (Val(j) * ShapeDerivXi(j)) : dphiy = dphiy + (Val(j) * ShapeDerivEta(j)) : dphiz = dphiz + (Val(j) * ShapeValue(j))
         Next
         ' When the determinant is zero or negative the sub returns without assigning Bx and By, so
         ' the caller keeps the values it passed in.
@@ -2743,12 +2743,12 @@ Class CBGlobal
         'wHAT IS THE THETA VALUE
 
         Dim ThetaValue As Double() = Nothing
-        Dim radiusValue As Double() = Nothing
-        Dim XValue As Double() = Nothing
+        Dim BrValue As Double() = Nothing
+        Dim BtValue As Double() = Nothing
 
         ' A nonzero Npoints makes BfieldAtArc sample once per straddling element. The arrays it
         ' returns are 1-based.
-        BfieldAtArc(radius, 0, 360, ThetaValue, radiusValue, XValue, 10)
+        BfieldAtArc(radius, 0, 360, ThetaValue, BrValue, BtValue, 10)
         Dim ThetaPoints As List(Of Double)
         Dim BrPoints As List(Of Double)
         Dim BtPoints As List(Of Double)
@@ -2774,15 +2774,15 @@ Class CBGlobal
             For j = 1 To ThetaValue.Length - 1
                 ThetaPoints.Add(Math.Round(ThetaValue(j) + angleStep * (i - 1), 4))
                 If i Mod 2 = 1 Then
-                    BrPoints.Add(radiusValue(j))
-                    BtPoints.Add(XValue(j))
+                    BrPoints.Add(BrValue(j))
+                    BtPoints.Add(BtValue(j))
                 Else
                     If IsOdd Then
-                        BrPoints.Add(-1 * radiusValue(j))
-                        BtPoints.Add(-1 * XValue(j))
+                        BrPoints.Add(-1 * BrValue(j))
+                        BtPoints.Add(-1 * BtValue(j))
                     Else
-                        BrPoints.Add(radiusValue(j))
-                        BtPoints.Add(XValue(j))
+                        BrPoints.Add(BrValue(j))
+                        BtPoints.Add(BtValue(j))
                     End If
                 End If
             Next

@@ -12,5 +12,5 @@ Public Class CConstants
     ''' <summary>
     ''' Chr(34) is the double-quote character.
     ''' </summary>
-    Public Shared backslash As String = Chr(34)
+    Public Shared DoubleQuote As String = Chr(34)
 End Class

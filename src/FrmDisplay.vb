@@ -69,11 +69,11 @@ Public Class FrmDisplay
             MainFEMAnalyser.Model.InfoText = ""
 
             'Update The Picture
-            bntClerAll_Click(Me, Nothing)
+            btnClearAll_Click(Me, Nothing)
 
             'HF Field Plots
             If Not MainFEMAnalyser.Model.MeshElements Is Nothing AndAlso MainFEMAnalyser.Model.MeshElements.Count > 1 Then
-                ' bntClerAll has just set every button to Standard. Each Button_Click flips its
+                ' btnClearAll has just set every button to Standard. Each Button_Click flips its
                 ' button, so B-field and flux lines end up Flat (shown).
                 Button_Click(Me.btnBfield, Nothing)
                 Button_Click(Me.btnFlux, Nothing)
@@ -82,7 +82,7 @@ Public Class FrmDisplay
                 Button_Click(Me.btnNodeChains, Nothing)
             End If
 
-            Form1_Activated(Me, Nothing)
+            FrmDisplay_Activated(Me, Nothing)
 
         End If
     End Sub
@@ -236,7 +236,7 @@ Public Class FrmDisplay
         End If
     End Sub
 
-    Private Sub Form1_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub FrmDisplay_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
 
         If Not (MainFEMAnalyser.Model Is Nothing) Then
             Me.Text = "FEMAG Model Analyzer" & " - " & MainFEMAnalyser.Model.Filename
@@ -265,11 +265,11 @@ Public Class FrmDisplay
         End If
     End Sub
 
-    Private Sub Form1_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub FrmDisplay_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         Me.Dispose()
     End Sub
 
-    Private Sub Form1_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.GotFocus
+    Private Sub FrmDisplay_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.GotFocus
         ' Sets the title to the bare file name, while Activated adds the application prefix.
         If Not MainFEMAnalyser.Model Is Nothing Then
             Me.Text = MainFEMAnalyser.Model.Filename
@@ -280,7 +280,7 @@ Public Class FrmDisplay
         End If
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmDisplay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Not museGDI Then
             OurView1.RefreshControl()
         Else
@@ -313,7 +313,7 @@ Public Class FrmDisplay
                     If TypeOf ctrl Is Button Then
 
                         ' The designer stores Tags as strings such as "12", which are converted
-                        ' here. bntClerAll has no Tag, so it reads as 0.
+                        ' here. btnClearAll has no Tag, so it reads as 0.
                         Dim PlotNumber As Integer = CType((CType(ctrl, Button).Tag), Integer)
 
                         If mFieldPlotType = enumFieldPlotType.OnlyMesh AndAlso PlotNumber = PlotTypes.Mesh Then
@@ -383,7 +383,7 @@ Public Class FrmDisplay
     ''' <summary>
     ''' Clearing resets every button to Standard so the toggle state matches the now empty model.
     ''' </summary>
-    Private Sub bntClerAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bntClerAll.Click
+    Private Sub btnClearAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClearAll.Click
         If Not MainFEMAnalyser.Model Is Nothing Then
             MainFEMAnalyser.Model.Clear_all_Plots()
         End If
@@ -430,7 +430,7 @@ Public Class FrmDisplay
         End If
     End Sub
 
-    Private Sub OurView2_Click(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles OurView1.MouseClick
+    Private Sub OurView1_Click(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles OurView1.MouseClick
         OurView1.Focus()
     End Sub
 
@@ -787,7 +787,7 @@ Public Class FrmDisplay
         If MainFEMAnalyser.Model.Item(plotnumber) Is Nothing Then Exit Sub
 
         'Als Zuerst Clear All
-        bntClerAll.PerformClick()
+        btnClearAll.PerformClick()
 
         'Jetzt Show Saved Plot im Model Class ausführen
         MainFEMAnalyser.Model.ShowSavedPlot(plotnumber)

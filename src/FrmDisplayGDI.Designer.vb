@@ -34,7 +34,7 @@ Partial Class FrmDisplay
         Me.btnFlux = New System.Windows.Forms.Button
         Me.btnMaterial = New System.Windows.Forms.Button
         Me.btnGeoAreas = New System.Windows.Forms.Button
-        Me.bntClerAll = New System.Windows.Forms.Button
+        Me.btnClearAll = New System.Windows.Forms.Button
         Me.btnVectPot = New System.Windows.Forms.Button
         Me.btnMesh = New System.Windows.Forms.Button
         Me.btnNodeChains = New System.Windows.Forms.Button
@@ -163,14 +163,14 @@ Partial Class FrmDisplay
         Me.btnGeoAreas.Text = "Geo Areas"
         Me.btnGeoAreas.UseVisualStyleBackColor = True
         '
-        'bntClerAll
+        'btnClearAll
         '
-        Me.bntClerAll.Location = New System.Drawing.Point(3, 3)
-        Me.bntClerAll.Name = "bntClerAll"
-        Me.bntClerAll.Size = New System.Drawing.Size(108, 23)
-        Me.bntClerAll.TabIndex = 0
-        Me.bntClerAll.Text = "Clear All"
-        Me.bntClerAll.UseVisualStyleBackColor = True
+        Me.btnClearAll.Location = New System.Drawing.Point(3, 3)
+        Me.btnClearAll.Name = "btnClearAll"
+        Me.btnClearAll.Size = New System.Drawing.Size(108, 23)
+        Me.btnClearAll.TabIndex = 0
+        Me.btnClearAll.Text = "Clear All"
+        Me.btnClearAll.UseVisualStyleBackColor = True
         '
         'btnVectPot
         '
@@ -572,7 +572,7 @@ Partial Class FrmDisplay
         '
         'FlowLayoutPanel1
         '
-        Me.FlowLayoutPanel1.Controls.Add(Me.bntClerAll)
+        Me.FlowLayoutPanel1.Controls.Add(Me.btnClearAll)
         Me.FlowLayoutPanel1.Controls.Add(Me.btnGeoPoints)
         Me.FlowLayoutPanel1.Controls.Add(Me.btnGeoLines)
         Me.FlowLayoutPanel1.Controls.Add(Me.btnGeoAreas)
@@ -671,7 +671,7 @@ Partial Class FrmDisplay
     Friend WithEvents msPlot As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents btnMesh As System.Windows.Forms.Button
     Friend WithEvents btnVectPot As System.Windows.Forms.Button
-    Friend WithEvents bntClerAll As System.Windows.Forms.Button
+    Friend WithEvents btnClearAll As System.Windows.Forms.Button
     Friend WithEvents btnMaterial As System.Windows.Forms.Button
     Friend WithEvents btnGeoAreas As System.Windows.Forms.Button
     Friend WithEvents btnFlux As System.Windows.Forms.Button

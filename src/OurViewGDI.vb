@@ -719,7 +719,7 @@ Friend Class OurViewGDI
     End Property
 #End Region
 
-    Private Sub MyPicBox_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
+    Private Sub OurViewGDI_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
         ' Converts the last reported model position back to the screen so + and - zoom around the
         ' cursor. They still need a prior click, like the wheel.
         Dim RealmouseOld As CPoint = ScreenCoord(MouseRealPosX, MouseRealPosy)

@@ -23,10 +23,10 @@ Public Class FormTests
     <Fact>
     Public Sub PlotButtonsToggleTheirPlotAndClearAllTurnsAllOff()
         Using form = StartForm(DataFile("sample.i7"))
-            form.bntClerAll.PerformClick()
+            form.btnClearAll.PerformClick()
             Dim legends As New List(Of PlotTypes)
             For Each button In form.FlowLayoutPanel1.Controls.OfType(Of Button)()
-                If button Is form.bntClerAll OrElse Not button.Visible Then Continue For
+                If button Is form.btnClearAll OrElse Not button.Visible Then Continue For
                 Dim type = CType(CInt(button.Tag), PlotTypes)
                 button.PerformClick()
                 Assert.Equal(FlatStyle.Flat, button.FlatStyle)
@@ -43,7 +43,7 @@ Public Class FormTests
             form.btnMesh.PerformClick()
             Assert.False(PlotOf(PlotTypes.Mesh).ShowPlot)
             Assert.Equal(FlatStyle.Standard, form.btnMesh.FlatStyle)
-            form.bntClerAll.PerformClick()
+            form.btnClearAll.PerformClick()
             Assert.Empty(MainFEMAnalyser.Model.AssignButton())
             Assert.All(form.FlowLayoutPanel1.Controls.OfType(Of Button)(), Sub(b) Assert.Equal(FlatStyle.Standard, b.FlatStyle))
         End Using
@@ -65,7 +65,7 @@ Public Class FormTests
             Assert.Contains("|J|=0.7898 T", text)
             Assert.Contains("r=1024", text)
             Assert.Contains("|Mr|=0 mT", text)
-            form.bntClerAll.PerformClick()
+            form.btnClearAll.PerformClick()
             Fire(form.OurView2, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, CInt(screen.X), CInt(screen.Y), 0))
             Assert.DoesNotContain("|B|", form.lblMouse.Text)
         End Using
@@ -74,7 +74,7 @@ Public Class FormTests
     <Fact>
     Public Sub ShowAxisDrawsTheAxisArrows()
         Using form = StartForm(DataFile("sample.i7"))
-            form.bntClerAll.PerformClick()
+            form.btnClearAll.PerformClick()
             form.ShowAxisToolStripMenuItem.PerformClick()
             Assert.True(form.OurView2.ShowAxis)
             Dim redPixels = Function() CountPixels(form, New Rectangle(Point.Empty, form.OurView2.Size), Function(c) c.ToArgb = Color.Red.ToArgb)

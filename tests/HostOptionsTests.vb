@@ -21,7 +21,7 @@ Public Class HostOptionsTests
             Assert.Contains(CInt(PlotTypes.Losses), saved.PlotActivated)
 
             ' The info text is drawn at the top left of the view.
-            form.bntClerAll.PerformClick()
+            form.btnClearAll.PerformClick()
             Dim darkPixelsTopLeft = Function() CountPixels(form, New Rectangle(0, 0, 100, 20), Function(c) c.GetBrightness < 0.5)
             Assert.True(darkPixelsTopLeft() > 0)
             MainFEMAnalyser.Model.InfoText = ""

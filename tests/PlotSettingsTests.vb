@@ -3,7 +3,7 @@ Public Class PlotSettingsTests
     Public Sub VectorPotentialLegendIsEditedAndReset()
         Using form = StartForm(DataFile("sample.i7"))
             Dim model = MainFEMAnalyser.Model
-            form.bntClerAll.PerformClick()
+            form.btnClearAll.PerformClick()
             form.btnVectPot.PerformClick()
             form.cmsLegend.Show(form.OurView2, New Point(10, 10))
             Assert.True(form.msMinValue.Visible)
@@ -53,7 +53,7 @@ Public Class PlotSettingsTests
     <Fact>
     Public Sub SettingsMenuStaysClosedWithoutAFieldOrFluxPlot()
         Using form = StartForm(DataFile("sample.i7"))
-            form.bntClerAll.PerformClick()
+            form.btnClearAll.PerformClick()
             form.btnMesh.PerformClick()
             form.cmsLegend.Show(form.OurView2, New Point(10, 10))
             Assert.False(form.cmsLegend.Visible)
