@@ -95,9 +95,9 @@ Class CBGlobal
         ReDim mSavedPlots(2)
         ' The B field legend is preset to 0..2 and marked as user-set, so ValuesBoundingBox leaves
         ' it alone until ResetLegend or LegendUser clears the flag.
-        mLegendMin(2) = 0.0   'B Field
-        mLegendMax(2) = 2.0   'B Field
-        mLegendUser(2) = True
+        mLegendMin(LegendTypes.Bfield) = 0.0   'B Field
+        mLegendMax(LegendTypes.Bfield) = 2.0   'B Field
+        mLegendUser(LegendTypes.Bfield) = True
 
         mBFieldCalcDone = False
         mASCIIFileDone = False
@@ -117,7 +117,7 @@ Class CBGlobal
     ''' updates move it again.
     ''' </summary>
     Sub ResetLegend(ByVal ValueIndex As Integer)
-        If ValueIndex <> 2 Or True = True Then
+        If ValueIndex <> LegendTypes.Bfield Or True = True Then
             'redefine the default values of the Legend max and min
             mLegendMax(ValueIndex) = mValueMax(ValueIndex)
             mLegendMin(ValueIndex) = mValueMin(ValueIndex)
@@ -390,14 +390,14 @@ Class CBGlobal
         Dim NFluxLines As Integer
         Dim i As Integer
         NFluxLines = NLines + 1  'to avoid flux and boundary lines
-        Dist = (mValueMax(1) - mValueMin(1)) / NFluxLines
+        Dist = (mValueMax(LegendTypes.FluxLines) - mValueMin(LegendTypes.FluxLines)) / NFluxLines
         mFluxLines = New ArrayList
         ' Entry 0 stays Nothing so line numbers start at 1, as DrawThisPlot and ObjectToDraw read
         ' them.
         mFluxLines.Add(Nothing)     'So indexing of fluxlines matches with fluxlance index
         Dim VpAll(NLines) As Double
         For i = 1 To NLines
-            VpAll(i) = mValueMin(1) + Dist * i
+            VpAll(i) = mValueMin(LegendTypes.FluxLines) + Dist * i
             DefineFluxLines(VpAll(i))
         Next
 
@@ -636,7 +636,7 @@ Class CBGlobal
 
         mMeshNodes.Add(Item)
         FindBoundingBox(XCoord, YCoord) 'adapts the bounding box if the actual point is out of the bounding box
-        ValuesBoundingBox(VRe, 1)
+        ValuesBoundingBox(VRe, LegendTypes.FluxLines)
         Item = Nothing
     End Function
 
@@ -740,7 +740,7 @@ Class CBGlobal
 
         mMeshElements.Add(Element)
         'WE REALLY ARE INTERESTED VALUES ONLY 
-        ValuesBoundingBox(Math.Round(1 / RelucXIn, 4), 7)
+        ValuesBoundingBox(Math.Round(1 / RelucXIn, 4), LegendTypes.Permeability)
         Element = Nothing
     End Function
 
@@ -828,7 +828,7 @@ Class CBGlobal
 
         CurDensity = -1 * GeoAreaTmp.CurD_Re / 1000000
         CType(mMeshElements(MeshElementIndex), CBMeshElement).CurrentDensity = CurDensity
-        ValuesBoundingBox(CurDensity, 8)
+        ValuesBoundingBox(CurDensity, LegendTypes.I_Souren)
 
         mGeoAreas.Item(AreaNumber) = GeoAreaTmp
         GeoAreaTmp = Nothing
@@ -921,7 +921,7 @@ Class CBGlobal
         If mValueMax(ValueIndex) < ValueIn Then mValueMax(ValueIndex) = ValueIn
         If mValueMin(ValueIndex) > ValueIn Then mValueMin(ValueIndex) = ValueIn
 
-        If ValueIndex <> 2 Or True = True Then
+        If ValueIndex <> LegendTypes.Bfield Or True = True Then
             If mLegendUser(ValueIndex) = False Then
                 mLegendMax(ValueIndex) = mValueMax(ValueIndex)
                 mLegendMin(ValueIndex) = mValueMin(ValueIndex)
@@ -1086,20 +1086,20 @@ Class CBGlobal
 
                 ' Index 2 keeps its preset 0..2 legend because mLegendUser(2) starts True; only
                 ' its computed extremes change here.
-                ValuesBoundingBox(CType(mMeshElements(i), CBMeshElement).B_ABS, 2)
+                ValuesBoundingBox(CType(mMeshElements(i), CBMeshElement).B_ABS, LegendTypes.Bfield)
                 ValuesBoundingBox(Brad, 3)
                 ValuesBoundingBox(Bphi, 4)
-                ValuesBoundingBox(CType(mMeshElements(i), CBMeshElement).Hc, 5)
+                ValuesBoundingBox(CType(mMeshElements(i), CBMeshElement).Hc, LegendTypes.H)
 
                 'INTEREST IN MANISFES  MAGNITZATION ONLY 
 
                 If CType(mMeshElements(i), CBMeshElement).Mag_Sum <> 0 Then
                     ' Only nonzero Mag_Sum enters range 9, so unmagnetized elements do not pull
                     ' the minimum down to zero.
-                    ValuesBoundingBox(CType(mMeshElements(i), CBMeshElement).Mag_Sum, 9)
+                    ValuesBoundingBox(CType(mMeshElements(i), CBMeshElement).Mag_Sum, LegendTypes.Br)
                 End If
 
-                ValuesBoundingBox(CType(mMeshElements(i), CBMeshElement).J_ABS, 10)
+                ValuesBoundingBox(CType(mMeshElements(i), CBMeshElement).J_ABS, LegendTypes.J)
 
             Next
 
@@ -2236,7 +2236,7 @@ Class CBGlobal
                     PlotSettingsTmp.ShowLegend = True
                     PlotSettingsTmp.PlotObjectIndex = Plotobjects
                     PlotSettingsTmp.PlotObjectType = PlotObjectTypes
-                    PlotSettingsTmp.ValueIndex = 1
+                    PlotSettingsTmp.ValueIndex = LegendTypes.FluxLines
                     PlotSettingsTmp.priority = 400
                 Case PlotTypes.Bfield_ABS
                     Calculate_Inductances()
@@ -2258,7 +2258,7 @@ Class CBGlobal
                     PlotSettingsTmp.ShowLegend = True
                     PlotSettingsTmp.PlotObjectIndex = Plotobjects
                     PlotSettingsTmp.PlotObjectType = PlotObjectTypes
-                    PlotSettingsTmp.ValueIndex = 2
+                    PlotSettingsTmp.ValueIndex = LegendTypes.Bfield
                     PlotSettingsTmp.priority = 400
 
                 Case PlotTypes.Demagnetization
@@ -2279,7 +2279,7 @@ Class CBGlobal
                     PlotSettingsTmp.ShowLegend = True
                     PlotSettingsTmp.PlotObjectIndex = Plotobjects
                     PlotSettingsTmp.PlotObjectType = PlotObjectTypes
-                    PlotSettingsTmp.ValueIndex = 5
+                    PlotSettingsTmp.ValueIndex = LegendTypes.H
                     PlotSettingsTmp.priority = 400
 
                 ' No field calculation is needed here because AddMeshElement already fills the
@@ -2301,7 +2301,7 @@ Class CBGlobal
                     PlotSettingsTmp.ShowLegend = True
                     PlotSettingsTmp.PlotObjectIndex = Plotobjects
                     PlotSettingsTmp.PlotObjectType = PlotObjectTypes
-                    PlotSettingsTmp.ValueIndex = 7
+                    PlotSettingsTmp.ValueIndex = LegendTypes.Permeability
                     PlotSettingsTmp.priority = 400
 
                 Case PlotTypes.Losses
@@ -2321,7 +2321,7 @@ Class CBGlobal
                     PlotSettingsTmp.ShowLegend = True
                     PlotSettingsTmp.PlotObjectIndex = Plotobjects
                     PlotSettingsTmp.PlotObjectType = PlotObjectTypes
-                    PlotSettingsTmp.ValueIndex = 6
+                    PlotSettingsTmp.ValueIndex = LegendTypes.P
                     PlotSettingsTmp.priority = 400
 
                 Case PlotTypes.Flux_Lines
@@ -2372,7 +2372,7 @@ Class CBGlobal
                     PlotSettingsTmp.ShowLegend = True
                     PlotSettingsTmp.PlotObjectIndex = Plotobjects
                     PlotSettingsTmp.PlotObjectType = PlotObjectTypes
-                    PlotSettingsTmp.ValueIndex = 8
+                    PlotSettingsTmp.ValueIndex = LegendTypes.I_Souren
                     PlotSettingsTmp.priority = 400
                 Case PlotTypes.Remanence
                     Calculate_Inductances()
@@ -2398,7 +2398,7 @@ Class CBGlobal
                     PlotSettingsTmp.ShowLegend = True
                     PlotSettingsTmp.PlotObjectIndex = Plotobjects
                     PlotSettingsTmp.PlotObjectType = PlotObjectTypes
-                    PlotSettingsTmp.ValueIndex = 9
+                    PlotSettingsTmp.ValueIndex = LegendTypes.Br
                     PlotSettingsTmp.priority = 400
                 Case PlotTypes.MagPolarization
                     Calculate_Inductances()
@@ -2418,7 +2418,7 @@ Class CBGlobal
                     PlotSettingsTmp.ShowLegend = True
                     PlotSettingsTmp.PlotObjectIndex = Plotobjects
                     PlotSettingsTmp.PlotObjectType = PlotObjectTypes
-                    PlotSettingsTmp.ValueIndex = 10
+                    PlotSettingsTmp.ValueIndex = LegendTypes.J
                     PlotSettingsTmp.priority = 400
 
             End Select
@@ -2502,21 +2502,21 @@ Class CBGlobal
                     ' whose range has the same index.
                     If localplot.ValueIndex = 0 Then
                         DrawItem.Color = Color.Gray
-                    ElseIf localplot.ValueIndex = 1 Then
+                    ElseIf localplot.ValueIndex = LegendTypes.FluxLines Then
                         DrawItem.Color = ThermalColors(CType(mMeshElements(ObjectIndex), CBMeshElement).VP, localplot.ValueIndex)
-                    ElseIf localplot.ValueIndex = 2 Then
+                    ElseIf localplot.ValueIndex = LegendTypes.Bfield Then
                         DrawItem.Color = ThermalColors(CType(mMeshElements(ObjectIndex), CBMeshElement).B_ABS, localplot.ValueIndex)
-                    ElseIf localplot.ValueIndex = 5 Then
+                    ElseIf localplot.ValueIndex = LegendTypes.H Then
                         DrawItem.Color = ThermalColors(CType(mMeshElements(ObjectIndex), CBMeshElement).Hc, localplot.ValueIndex)
-                    ElseIf localplot.ValueIndex = 6 Then
+                    ElseIf localplot.ValueIndex = LegendTypes.P Then
                         DrawItem.Color = ThermalColors(CType(mMeshElements(ObjectIndex), CBMeshElement).Pout, localplot.ValueIndex)
-                    ElseIf localplot.ValueIndex = 7 Then
+                    ElseIf localplot.ValueIndex = LegendTypes.Permeability Then
                         DrawItem.Color = ThermalColors(1 / CType(mMeshElements(ObjectIndex), CBMeshElement).RelucX, localplot.ValueIndex)
-                    ElseIf localplot.ValueIndex = 8 Then
+                    ElseIf localplot.ValueIndex = LegendTypes.I_Souren Then
                         DrawItem.Color = ThermalColors(CType(mMeshElements(ObjectIndex), CBMeshElement).CurrentDensity, localplot.ValueIndex)
-                    ElseIf localplot.ValueIndex = 9 Then
+                    ElseIf localplot.ValueIndex = LegendTypes.Br Then
                         DrawItem.Color = ThermalColors(CType(mMeshElements(ObjectIndex), CBMeshElement).Mag_Sum, localplot.ValueIndex)
-                    ElseIf localplot.ValueIndex = 10 Then
+                    ElseIf localplot.ValueIndex = LegendTypes.J Then
                         DrawItem.Color = ThermalColors(CType(mMeshElements(ObjectIndex), CBMeshElement).J_ABS, localplot.ValueIndex)
                     End If
                     For i = 0 To DrawItem.Points.Count - 1
@@ -2525,9 +2525,9 @@ Class CBGlobal
                         ' nodes take the element colour.
                         If localplot.ShadeOptions = Shading.Smooth Then
                             Select Case localplot.ValueIndex
-                                Case 1
+                                Case LegendTypes.FluxLines
                                     pPoint.Color = ThermalColors(pPoint.V_Re, localplot.ValueIndex)
-                                Case 2
+                                Case LegendTypes.Bfield
                                     pPoint.Color = ThermalColors(pPoint(ObjectIndex), localplot.ValueIndex)
                             End Select
                         Else

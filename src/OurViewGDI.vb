@@ -364,21 +364,21 @@ Friend Class OurViewGDI
                 Tminbuffer = mDrawingObject.LegendMin(plot.ValueIndex)
             End If
             Select Case plot.ValueIndex
-                Case 1
+                Case LegendTypes.FluxLines
                     ValueText = "V-Potential [Vs/m]"
-                Case 2
+                Case LegendTypes.Bfield
                     ValueText = "|B| [T]"
-                Case 5
+                Case LegendTypes.H
                     ValueText = "-H [kA/m]"
-                Case 6
+                Case LegendTypes.P
                     ValueText = "Pden [W/kg]"
-                Case 7
+                Case LegendTypes.Permeability
                     ValueText = CConstants.MicroString & "r"
-                Case 8
+                Case LegendTypes.I_Souren
                     ValueText = "i_den [A/mm^2]"
-                Case 9
+                Case LegendTypes.Br
                     ValueText = "Mr [mT]"
-                Case 10
+                Case LegendTypes.J
                     ValueText = "|J| [T]"
             End Select
         End If
