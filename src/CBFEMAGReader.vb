@@ -134,62 +134,62 @@ Friend Class CBFEMAGReader
     End Function
 
     Private Function L01_Header_i7() As Boolean
-        Me.mGlobal.Variables.NGeoPoints = Convert.ToInt32(Me.tmpReader.FemagI7Data.NGeoPoints)
+        Me.mGlobal.Variables.NGeoPoints = Me.tmpReader.FemagI7Data.NGeoPoints
         Me.mGlobal.GeoPoints = New ArrayList(Me.mGlobal.Variables.NGeoPoints + 1)
         Me.mGlobal.GeoPoints.Add(Nothing)
 
-        Me.mGlobal.Variables.NGeoObjects = Convert.ToInt32(Me.tmpReader.FemagI7Data.NGeoObjects)
+        Me.mGlobal.Variables.NGeoObjects = Me.tmpReader.FemagI7Data.NGeoObjects
         Me.mGlobal.GeoObjects = New ArrayList(Me.mGlobal.Variables.NGeoObjects + 1)
         Me.mGlobal.GeoObjects.Add(Nothing)
 
-        Me.mGlobal.Variables.NMeshNodes = Convert.ToInt32(Me.tmpReader.FemagI7Data.NMeshNodes)
+        Me.mGlobal.Variables.NMeshNodes = Me.tmpReader.FemagI7Data.NMeshNodes
         Me.mGlobal.MeshNodes = New ArrayList(Me.mGlobal.Variables.NMeshNodes + 1)
         Me.mGlobal.MeshNodes.Add(Nothing)
 
-        Me.mGlobal.Variables.NMeshNodeToMeshElements = Convert.ToInt32(Me.tmpReader.FemagI7Data.NMeshNodeToMeshElements)
+        Me.mGlobal.Variables.NMeshNodeToMeshElements = Me.tmpReader.FemagI7Data.NMeshNodeToMeshElements
 
-        Me.mGlobal.Variables.NNodeChains = Convert.ToInt32(Me.tmpReader.FemagI7Data.NNodeChains)
+        Me.mGlobal.Variables.NNodeChains = Me.tmpReader.FemagI7Data.NNodeChains
         Me.mGlobal.NodeChains = New ArrayList(Me.mGlobal.Variables.NNodeChains + 1)
         Me.mGlobal.NodeChains.Add(Nothing)
 
-        Me.mGlobal.Variables.NMeshElements = Convert.ToInt32(Me.tmpReader.FemagI7Data.NMeshElements)
+        Me.mGlobal.Variables.NMeshElements = Me.tmpReader.FemagI7Data.NMeshElements
         Me.mGlobal.MeshElements = New ArrayList(Me.mGlobal.Variables.NMeshElements + 1)
         Me.mGlobal.MeshElements.Add(Nothing)
 
-        Me.mGlobal.Variables.NMeshElementsToMeshNodes = Convert.ToInt32(Me.tmpReader.FemagI7Data.NMeshElementsToMeshNodes)
+        Me.mGlobal.Variables.NMeshElementsToMeshNodes = Me.tmpReader.FemagI7Data.NMeshElementsToMeshNodes
 
-        Me.mGlobal.Variables.NGeoAreas = Convert.ToInt32(Me.tmpReader.FemagI7Data.NGeoAreas)
+        Me.mGlobal.Variables.NGeoAreas = Me.tmpReader.FemagI7Data.NGeoAreas
         Me.mGlobal.GeoAreas = New ArrayList(Me.mGlobal.Variables.NGeoAreas + 1)
         Me.mGlobal.GeoAreas.Add(Nothing)
 
-        Me.mGlobal.Variables.NGeoAreasToMeshElements = Convert.ToInt32(Me.tmpReader.FemagI7Data.NGeoAreasToMeshElements)
-        Me.mGlobal.Variables.NGeoAreasToNodeChains = Convert.ToInt32(Me.tmpReader.FemagI7Data.NGeoAreasToNodeChains)
+        Me.mGlobal.Variables.NGeoAreasToMeshElements = Me.tmpReader.FemagI7Data.NGeoAreasToMeshElements
+        Me.mGlobal.Variables.NGeoAreasToNodeChains = Me.tmpReader.FemagI7Data.NGeoAreasToNodeChains
 
-        Me.mGlobal.Variables.NSubregions = Convert.ToInt32(Me.tmpReader.FemagI7Data.NSubregions)
+        Me.mGlobal.Variables.NSubregions = Me.tmpReader.FemagI7Data.NSubregions
         Me.mGlobal.SubRegions = New ArrayList(Me.mGlobal.Variables.NSubregions + 1)
         Me.mGlobal.SubRegions.Add(Nothing)
 
-        Me.mGlobal.Variables.NSubregionsToGeoAreas = Convert.ToInt32(Me.tmpReader.FemagI7Data.NSubregionsToGeoAreas)
+        Me.mGlobal.Variables.NSubregionsToGeoAreas = Me.tmpReader.FemagI7Data.NSubregionsToGeoAreas
 
-        Me.mGlobal.Variables.NWB = Convert.ToInt32(Me.tmpReader.FemagI7Data.NWB)
+        Me.mGlobal.Variables.NWB = Me.tmpReader.FemagI7Data.NWB
         Me.mGlobal.Windings = New ArrayList(Me.mGlobal.Variables.NWB + 1)
         Me.mGlobal.Windings.Add(Nothing)
 
 
-        Me.mGlobal.Variables.NWBToSubregions = Convert.ToInt32(Me.tmpReader.FemagI7Data.NWBToSubregions)
+        Me.mGlobal.Variables.NWBToSubregions = Me.tmpReader.FemagI7Data.NWBToSubregions
 
-        Me.mGlobal.Variables.NOB = Convert.ToInt32(Me.tmpReader.FemagI7Data.NOB)
-        Me.mGlobal.Variables.NOBToSubregions = Convert.ToInt32(Me.tmpReader.FemagI7Data.NOBToSubregions)
+        Me.mGlobal.Variables.NOB = Me.tmpReader.FemagI7Data.NOB
+        Me.mGlobal.Variables.NOBToSubregions = Me.tmpReader.FemagI7Data.NOBToSubregions
 
-        Me.mGlobal.Variables.NDV = Convert.ToInt32(Me.tmpReader.FemagI7Data.NDV)
-        Me.mGlobal.Variables.NDVToOB = Convert.ToInt32(Me.tmpReader.FemagI7Data.NDVToOB)
+        Me.mGlobal.Variables.NDV = Me.tmpReader.FemagI7Data.NDV
+        Me.mGlobal.Variables.NDVToOB = Me.tmpReader.FemagI7Data.NDVToOB
 
-        Me.mGlobal.Variables.NMC = Convert.ToInt32(Me.tmpReader.FemagI7Data.NMC)
-        Me.mGlobal.Variables.NCF = Convert.ToInt32(Me.tmpReader.FemagI7Data.NCF)
-        Me.mGlobal.Variables.NCF_MC = Convert.ToInt32(Me.tmpReader.FemagI7Data.NCF_MC)
+        Me.mGlobal.Variables.NMC = Me.tmpReader.FemagI7Data.NMC
+        Me.mGlobal.Variables.NCF = Me.tmpReader.FemagI7Data.NCF
+        Me.mGlobal.Variables.NCF_MC = Me.tmpReader.FemagI7Data.NCF_MC
 
-        Me.mGlobal.Variables.NWN = Convert.ToInt32(Me.tmpReader.FemagI7Data.NWN)
-        Me.mGlobal.Variables.NWNToSW = Convert.ToInt32(Me.tmpReader.FemagI7Data.NWNToSW)
+        Me.mGlobal.Variables.NWN = Me.tmpReader.FemagI7Data.NWN
+        Me.mGlobal.Variables.NWNToSW = Me.tmpReader.FemagI7Data.NWNToSW
     End Function
 
     Private Sub L02_GeoPoints()
@@ -774,7 +774,7 @@ Friend Class CBFEMAGReader
                 Case 0 'First row
                     mGlobal.Parameters.Version = Convert.ToInt32(row.Substring(0, Int10))
                 Case 1
-                    mGlobal.Parameters.Title = CStr(row)
+                    mGlobal.Parameters.Title = row
                 Case 2
                     mGlobal.Parameters.Display(1) = FormatString(row.Substring(0, Dbl15)) * mScaleFactor
                     mGlobal.Parameters.Display(2) = FormatString(row.Substring(15, Dbl15)) * mScaleFactor
@@ -1395,7 +1395,7 @@ Friend Class CBFEMAGReader
             SR_FemagColor = CInt(FormatString(row.Substring(25, Int10)))
             Index = Index + 1
             row = CStr(mFemagData(Index))
-            SR_Name = CStr(row)
+            SR_Name = row
             Index = Index + 1
             row = CStr(mFemagData(Index))
             SR_Cur_Dir = CInt(FormatString(row.Substring(0, Int10)))
@@ -1498,7 +1498,7 @@ Friend Class CBFEMAGReader
             WB_FemagColor = CInt(FormatString(row.Substring(15, Int10)))
             Index = Index + 1
             row = CStr(mFemagData(Index))
-            WB_Name = CStr(row)
+            WB_Name = row
             Index = Index + 1
 
             row = CStr(mFemagData(Index))

@@ -1131,7 +1131,7 @@ Class CBGlobal
             Dim YX(y) As CPoint
             For k = 0 To y
                 If k = NodeOfEl.Count Then j = NodeOfEl(0) Else j = NodeOfEl(k)
-                Dim x As Double = CType(mMeshNodes(CInt(j)), CBPoint).X
+                Dim x As Double = CType(mMeshNodes(j), CBPoint).X
                 Dim D1 As Double = CType(mMeshNodes(j), CBPoint).Y
                 YX(k) = New CPoint(x, D1)
             Next
@@ -1177,7 +1177,7 @@ Class CBGlobal
             Dim YX(y) As CPoint
             For k = 0 To y
                 If k = NodeOfEl.Count Then j = NodeOfEl(0) Else j = NodeOfEl(k)
-                Dim x As Double = CType(mMeshNodes(CInt(j)), CBPoint).X
+                Dim x As Double = CType(mMeshNodes(j), CBPoint).X
                 Dim D1 As Double = CType(mMeshNodes(j), CBPoint).Y
                 YX(k) = New CPoint(x, D1)
             Next

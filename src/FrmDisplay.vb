@@ -652,12 +652,12 @@ Public Class FrmDisplay
                 ' boxes edit the BField legend.
                 If CType(ctrl, Button).FlatStyle = FlatStyle.Flat And MyButtonNumber = PlotTypes.Flux_Lines And FluxPlot = False Then
                     FluxPlot = True
-                    CType(Me.mstxtFluxLines, System.Windows.Forms.ToolStripControlHost).Text = MainFEMAnalyser.Model.FluxLinesNumber
+                    Me.mstxtFluxLines.Text = MainFEMAnalyser.Model.FluxLinesNumber
                 End If
 
                 If CType(ctrl, Button).FlatStyle = FlatStyle.Flat And (MyButtonNumber = PlotTypes.Sources Or MyButtonNumber = PlotTypes.Remanence) And MagVector = False Then
                     MagVector = True
-                    CType(Me.mstxtMagVector, System.Windows.Forms.ToolStripControlHost).Text = MainFEMAnalyser.Model.MagVectorLength
+                    Me.mstxtMagVector.Text = MainFEMAnalyser.Model.MagVectorLength
                 End If
 
                 If BoundaryPlot = False And CType(ctrl, Button).FlatStyle = FlatStyle.Flat And (MyButtonNumber = PlotTypes.Bfield_ABS Or MyButtonNumber = PlotTypes.Vector_Potential Or MyButtonNumber = PlotTypes.Demagnetization Or MyButtonNumber = PlotTypes.Losses Or MyButtonNumber = PlotTypes.Permeability Or MyButtonNumber = PlotTypes.Sources Or MyButtonNumber = PlotTypes.Remanence Or MyButtonNumber = PlotTypes.MagPolarization) Then
@@ -682,13 +682,13 @@ Public Class FrmDisplay
                             legendtype = LegendTypes.J
                     End Select
 
-                    CType(Me.txtMinValue, System.Windows.Forms.ToolStripControlHost).Text = MainFEMAnalyser.Model.LegendMin(legendtype)
+                    Me.txtMinValue.Text = MainFEMAnalyser.Model.LegendMin(legendtype)
                     ' txtMinValue.Tag holds the plot number and txtMaxValue.Tag holds the legend
                     ' type. txtMinMax_KeyDown and msReset_Click read them back.
                     Me.txtMinValue.Tag = MyButtonNumber
-                    CType(Me.txtMaxValue, System.Windows.Forms.ToolStripControlHost).Text = MainFEMAnalyser.Model.LegendMax(legendtype)
+                    Me.txtMaxValue.Text = MainFEMAnalyser.Model.LegendMax(legendtype)
                     Me.txtMaxValue.Tag = legendtype
-                    CType(Me.txtNsplits, System.Windows.Forms.ToolStripControlHost).Text = MainFEMAnalyser.Model.LegendNsplits(legendtype)
+                    Me.txtNsplits.Text = MainFEMAnalyser.Model.LegendNsplits(legendtype)
 
                 End If
 
@@ -721,14 +721,14 @@ Public Class FrmDisplay
             ' legend values. Those values are then parsed back below, so the legend stays
             ' unchanged.
             If myvalue = -10000000000.0 Then
-                CType(Me.txtMinValue, System.Windows.Forms.ToolStripControlHost).Text = MainFEMAnalyser.Model.LegendMin(CType(Me.txtMaxValue.Tag, Integer))
-                CType(Me.txtMaxValue, System.Windows.Forms.ToolStripControlHost).Text = MainFEMAnalyser.Model.LegendMax(CType(Me.txtMaxValue.Tag, Integer))
+                Me.txtMinValue.Text = MainFEMAnalyser.Model.LegendMin(CType(Me.txtMaxValue.Tag, Integer))
+                Me.txtMaxValue.Text = MainFEMAnalyser.Model.LegendMax(CType(Me.txtMaxValue.Tag, Integer))
             End If
 
             ' Min and max are always written as a pair, whichever box got the Enter, and
             ' LegendUser marks the range as set by the user.
-            MainFEMAnalyser.Model.LegendMin(CType(Me.txtMaxValue.Tag, Integer)) = MathNew.FormatString(CType(Me.txtMinValue, System.Windows.Forms.ToolStripControlHost).Text)
-            MainFEMAnalyser.Model.LegendMax(CType(Me.txtMaxValue.Tag, Integer)) = MathNew.FormatString(CType(Me.txtMaxValue, System.Windows.Forms.ToolStripControlHost).Text)
+            MainFEMAnalyser.Model.LegendMin(CType(Me.txtMaxValue.Tag, Integer)) = MathNew.FormatString(Me.txtMinValue.Text)
+            MainFEMAnalyser.Model.LegendMax(CType(Me.txtMaxValue.Tag, Integer)) = MathNew.FormatString(Me.txtMaxValue.Text)
             MainFEMAnalyser.Model.LegendUser(CType(Me.txtMaxValue.Tag, Integer)) = True
             MainFEMAnalyser.Model.DrawThisPlot(CType(Me.txtMinValue.Tag, PlotTypes), False)
 
