@@ -340,7 +340,7 @@ Friend Class CBFEMAGReader
         Dim AMeshElementToMeshNode_Pointer() As Integer
 
         k = 1
-        Dim Tot_ElemCount As Integer
+        Dim ElementNodePointer As Integer
         Dim ELEMENT_Type As Integer
         Dim ELEMENT_Area As Integer
         Dim ELEMENT_ReluctX As Double
@@ -349,9 +349,9 @@ Friend Class CBFEMAGReader
         Dim ELEMENT_MagnetY As Double
         For i = 1 To Me.tmpReader.FemagI7Data.NMeshElements
 
-            Tot_ElemCount = Me.tmpReader.FemagI7Data.ELEM_NextNodeLocal(i)
+            ElementNodePointer = Me.tmpReader.FemagI7Data.ELEM_NextNodeLocal(i)
 
-            ELEMENT_VpField(k) = Tot_ElemCount
+            ELEMENT_VpField(k) = ElementNodePointer
 
             ELEMENT_Type = Me.tmpReader.FemagI7Data.ELEM_ElementType(i)
             ELEMENT_Area = Me.tmpReader.FemagI7Data.ELEM_AreaNum(i)
@@ -360,7 +360,7 @@ Friend Class CBFEMAGReader
             ELEMENT_MagnetX = Me.tmpReader.FemagI7Data.ELEM_MagX(i)
             ELEMENT_MagnetY = Me.tmpReader.FemagI7Data.ELEM_MagY(i)
 
-            Me.mGlobal.AddMeshElement(Tot_ElemCount, ELEMENT_Type, ELEMENT_Area, _
+            Me.mGlobal.AddMeshElement(ElementNodePointer, ELEMENT_Type, ELEMENT_Area, _
             ELEMENT_ReluctX, ELEMENT_ReluctY, ELEMENT_MagnetX, ELEMENT_MagnetY)
 
             k = k + 1
@@ -707,7 +707,7 @@ Friend Class CBFEMAGReader
 
         Dim l As Integer
         Dim Svo As Integer
-        Dim NewGeoArea As Integer
+        Dim NewSubregion As Integer
         Dim Steps As Integer
 
         For j = 1 To Me.mGlobal.Variables.NWB
@@ -719,10 +719,10 @@ Friend Class CBFEMAGReader
                 Steps += 1
                 CheckLink(Svo, Steps, AWindingToSubregion_Data)
                 l = Svo
-                NewGeoArea = AWindingToSubregion_Data(l)
+                NewSubregion = AWindingToSubregion_Data(l)
                 Svo = AWindingToSubregion_Pointer(l)
 
-                Me.mGlobal.AddSubRegionToWinding(j, NewGeoArea)
+                Me.mGlobal.AddSubRegionToWinding(j, NewSubregion)
             End While
         Next j
 
@@ -1138,7 +1138,7 @@ Friend Class CBFEMAGReader
         Dim AMeshElementToMeshNode_Pointer() As Integer
 
         j = 1
-        Dim Tot_ElemCount As Integer
+        Dim ElementNodePointer As Integer
         Dim ELEMENT_Type As Integer
         Dim ELEMENT_Area As Integer
         Dim ELEMENT_ReluctX As Double
@@ -1150,8 +1150,8 @@ Friend Class CBFEMAGReader
 
             row = CStr(mFemagData(Index))
 
-            Tot_ElemCount = CInt(FormatString(row.Substring(5, Int10)))
-            ELEMENT_VpField(j) = Tot_ElemCount
+            ElementNodePointer = CInt(FormatString(row.Substring(5, Int10)))
+            ELEMENT_VpField(j) = ElementNodePointer
 
             ELEMENT_Type = CInt(FormatString(row.Substring(15, Int5)))
             ELEMENT_Area = CInt(FormatString(row.Substring(20, Int10)))
@@ -1160,7 +1160,7 @@ Friend Class CBFEMAGReader
             ELEMENT_MagnetX = FormatString(row.Substring(60, Dbl15))
             ELEMENT_MagnetY = FormatString(row.Substring(75, Dbl15))
 
-            Me.mGlobal.AddMeshElement(Tot_ElemCount, ELEMENT_Type, ELEMENT_Area, _
+            Me.mGlobal.AddMeshElement(ElementNodePointer, ELEMENT_Type, ELEMENT_Area, _
             ELEMENT_ReluctX, ELEMENT_ReluctY, ELEMENT_MagnetX, ELEMENT_MagnetY)
 
             j += 1
@@ -1544,7 +1544,7 @@ Friend Class CBFEMAGReader
 
         Dim l As Integer
         Dim Svo As Integer
-        Dim NewGeoArea As Integer
+        Dim NewSubregion As Integer
         Dim Steps As Integer
         For j = 1 To Me.mGlobal.Variables.NWB
 
@@ -1555,10 +1555,10 @@ Friend Class CBFEMAGReader
                 Steps += 1
                 CheckLink(Svo, Steps, AWindingToSubregion_Data)
                 l = Svo
-                NewGeoArea = AWindingToSubregion_Data(l)
+                NewSubregion = AWindingToSubregion_Data(l)
                 Svo = AWindingToSubregion_Pointer(l)
 
-                Me.mGlobal.AddSubRegionToWinding(j, NewGeoArea)
+                Me.mGlobal.AddSubRegionToWinding(j, NewSubregion)
             End While
         Next j
 

@@ -893,16 +893,16 @@ Class CBGlobal
     End Function
 
     Sub AddSubRegionToWinding(ByVal Winding As Integer, ByVal SubregionIndex As Integer)
-        Dim SubregionTMP As CBWinding
+        Dim WindingTmp As CBWinding
         If mWindings.Item(Winding) Is Nothing = False Then
-            SubregionTMP = CType(mWindings.Item(Winding), CBWinding)
+            WindingTmp = CType(mWindings.Item(Winding), CBWinding)
             mWindings.Item(Winding) = Nothing
         Else
-            SubregionTMP = New CBWinding
+            WindingTmp = New CBWinding
         End If
-        SubregionTMP.AddSubregion(SubregionIndex)
-        mWindings.Item(Winding) = SubregionTMP
-        SubregionTMP = Nothing
+        WindingTmp.AddSubregion(SubregionIndex)
+        mWindings.Item(Winding) = WindingTmp
+        WindingTmp = Nothing
     End Sub
 
     Private Sub FindBoundingBox(ByVal XIn As Double, ByVal YIn As Double)
@@ -1316,10 +1316,10 @@ Class CBGlobal
         Dim Dx As Double    'derivative used for the field components
         Dim E As Double
         Dim F As Double
-        Dim H As Double
+        Dim CosE As Double
         Dim SinE As Double
-        Dim Ic0 As Integer
-        Dim Mid1_index As Integer
+        Dim GeoAreaIndex As Integer
+        Dim nodenum As Integer
         Dim depth As Double
         Dim NodeOfEl As List(Of Integer) = CType(mMeshElements(elNum), CBMeshElement).MeshNodes
         Dim Nn2 As Integer = NodeOfEl.Count
@@ -1330,15 +1330,15 @@ Class CBGlobal
         Dim Val As Double()
         ReDim Y(Nn2), x(Nn2), Val(Nn2)
         For Ic = 1 To Nn2
-            Mid1_index = NodeOfEl(Ic - 1)
-            x(Ic) = CType(mMeshNodes(Mid1_index), CBPoint).X
-            Y(Ic) = CType(mMeshNodes(Mid1_index), CBPoint).Y
-            Val(Ic) = CType(mMeshNodes(Mid1_index), CBPoint).V_Re
+            nodenum = NodeOfEl(Ic - 1)
+            x(Ic) = CType(mMeshNodes(nodenum), CBPoint).X
+            Y(Ic) = CType(mMeshNodes(nodenum), CBPoint).Y
+            Val(Ic) = CType(mMeshNodes(nodenum), CBPoint).V_Re
         Next
         ' Element area numbers may carry a sign. The absolute value is the index into mGeoAreas.
-        Ic0 = Math.Abs(CType(mMeshElements(elNum), CBMeshElement).GeoAreaNum)
-        depth = CType(mGeoAreas(Ic0), CBGeoArea).Length
-        D = 0 : Dx = 0 : SinE = 0 : H = 1 : xt = 0 : Yt = 0
+        GeoAreaIndex = Math.Abs(CType(mMeshElements(elNum), CBMeshElement).GeoAreaNum)
+        depth = CType(mGeoAreas(GeoAreaIndex), CBGeoArea).Length
+        D = 0 : Dx = 0 : SinE = 0 : CosE = 1 : xt = 0 : Yt = 0
         'finds the center of the element 
         For Ic = 1 To Nn2
             ' The centre is the plain mean of the node coordinates, e.g. (0,0), (3,0), (0,3) give
@@ -1347,10 +1347,10 @@ Class CBGlobal
             Yt = Yt + Y(Ic)
         Next
         xt = xt / Nn2 : Yt = Yt / Nn2
-        ' H and SinE are cos(E) and sin(E) of the value returned in E. They form the rotation
+        ' CosE and SinE are cos(E) and sin(E) of the value returned in E. They form the rotation
         ' applied to the field below.
         CBFunction.CartToPolar(xt, Yt, F, E)
-        H = Math.Cos(E)
+        CosE = Math.Cos(E)
         SinE = Math.Sin(E)
         ' Triangle: Cramer's rule on the edges from node 1. dEL is Length times twice the signed
         ' area, so C = (dV/dy)/Length and B = (dV/dx)/Length. A is chosen so the fit equals V_Re
@@ -1422,8 +1422,8 @@ Class CBGlobal
         End If
         ' Rotation of (Bx, By) by the centre angle: Br = Bx*cos E + By*sin E and Bt = -Bx*sin E +
         ' By*cos E. For a centre with cos E = 0 and sin E = 1, Br = Dx*1000 and Bt = -D*1000.
-        Brad = MathNew.CDouble(D * H + Dx * SinE) * 1000                 'converting to Teslas
-        Bphi = MathNew.CDouble(-D * SinE + Dx * H) * 1000                   'converting to teslas
+        Brad = MathNew.CDouble(D * CosE + Dx * SinE) * 1000                 'converting to Teslas
+        Bphi = MathNew.CDouble(-D * SinE + Dx * CosE) * 1000                   'converting to teslas
         Cx = CType(xt, Single)
         Cy = CType(Yt, Single)
         'keep the Coeeficients of the element to enhance the drawing of Vp
@@ -2166,11 +2166,11 @@ Class CBGlobal
                         If Not NodeChainline Is Nothing Then
                             Plotobjects.Add(i)
                             PlotObjectTypes.Add(NodeChainline.Type)
-                            EndpointO = NodeChainline.StartPoint
-                            Plotobjects.Add(EndpointO)
-                            PlotObjectTypes.Add("Meshnode")
-                            StartPointO = NodeChainline.EndPoint
+                            StartPointO = NodeChainline.StartPoint
                             Plotobjects.Add(StartPointO)
+                            PlotObjectTypes.Add("Meshnode")
+                            EndpointO = NodeChainline.EndPoint
+                            Plotobjects.Add(EndpointO)
                             PlotObjectTypes.Add("Meshnode")
                         End If
                     Next
@@ -2453,10 +2453,10 @@ Class CBGlobal
             Dim pPoint As CBPoint
             Dim DrawItem As IBObjectType
             Dim Geoobject As CBGeoArea
-            Dim loopj As Integer, nextloop As Integer
-            Dim nodelist As ArrayList
+            Dim loopj As Integer, AreaIndex As Integer
+            Dim SubregionAreas As ArrayList
             Dim k As Integer
-            Dim subr As CBGeoArea
+            Dim SubregionArea As CBGeoArea
             'IGlobalobject will passed to the object where you can have access to the Global, class where all the plot and the  main data are
             Dim localplot As IBPlot = CType(mDrawObjects(Plotindex), IBPlot)
 
@@ -2551,17 +2551,17 @@ Class CBGlobal
                     Next
                     Geoobject = Nothing
                 Case UCase("Subregion")
-                    nodelist = New ArrayList(CType(mSubregions(ObjectIndex), CBSubregion).GeoAreas)
-                    For loopj = 0 To nodelist.Count - 1
-                        nextloop = CType(nodelist(loopj), Integer)
-                        subr = CType(mGeoAreas(nextloop), CBGeoArea)
-                        For k = 0 To subr.MeshElements.Count - 1
-                            DrawItem = CType(mMeshElements(CInt(subr.MeshElements(k))), IBObjectType)
+                    SubregionAreas = New ArrayList(CType(mSubregions(ObjectIndex), CBSubregion).GeoAreas)
+                    For loopj = 0 To SubregionAreas.Count - 1
+                        AreaIndex = CType(SubregionAreas(loopj), Integer)
+                        SubregionArea = CType(mGeoAreas(AreaIndex), CBGeoArea)
+                        For k = 0 To SubregionArea.MeshElements.Count - 1
+                            DrawItem = CType(mMeshElements(CInt(SubregionArea.MeshElements(k))), IBObjectType)
                             DrawItem.Color = CType(mSubregions(ObjectIndex), CBSubregion).Color
                             Draw.Add(DrawItem)
                         Next
                     Next
-                    nodelist = Nothing
+                    SubregionAreas = Nothing
             End Select
 
             localplot = Nothing

@@ -522,7 +522,7 @@ Partial Class CBMeshElement
         Dim Ym As Double = (-MagX) * MathNew.Sin(GlAngle) + MagY * MathNew.Cos(GlAngle)
         Dim MagB As Double
         Dim Sigma As Double
-        Dim relucx1 As Double
+        Dim BAlongMag As Double
         Dim Filed_corr As Double
 
         MagB = Math.Sqrt(Xm * Xm + Ym * Ym)
@@ -530,11 +530,11 @@ Partial Class CBMeshElement
         If Math.Abs(MagB) > 0 Then
             Sigma = MathNew.angleRAD(0, 0, Xm, Ym)
             ' This is the projection of (Br, Bt) onto the magnetization direction Sigma.
-            relucx1 = mBr * MathNew.Cos(Sigma) + mBt * MathNew.Sin(Sigma)
+            BAlongMag = mBr * MathNew.Cos(Sigma) + mBt * MathNew.Sin(Sigma)
             ' 795774.7154594767 is 1/mue0, so Filed_corr is the absolute value of RelucX/mue0,
             ' scaled by 1/1000.
             Filed_corr = Math.Abs(795774.7154594767 * mRelucX / 1000.0#)
-            mHc = (relucx1 - MagB) * Filed_corr
+            mHc = (BAlongMag - MagB) * Filed_corr
             ' Only a shortfall counts, so a projection at or above MagB yields Hc 0. Example: MagB
             ' 1.2, projection 0.8 and RelucX 1 give (0.8 - 1.2) * 795.77 = -318.3, which is stored
             ' as 318.3 after the Abs below.
@@ -556,16 +556,16 @@ Partial Class CBMeshElement
         Dim Ym As Double = (-MagX) * MathNew.Sin(GlAngle) + MagY * MathNew.Cos(GlAngle)
         Dim MagB As Double
         Dim Sigma As Double
-        Dim relucx1 As Double
+        Dim BAlongMag As Double
         Dim Filed_corr As Double
 
         MagB = Math.Sqrt(Xm * Xm + Ym * Ym)
 
         If Math.Abs(MagB) > 0 AndAlso Math.Abs(mRelucX) = Math.Abs(mRelucY) Then
             Sigma = MathNew.angleRAD(0, 0, Xm, Ym)
-            relucx1 = mBr * MathNew.Cos(Sigma) + mBt * MathNew.Sin(Sigma)
+            BAlongMag = mBr * MathNew.Cos(Sigma) + mBt * MathNew.Sin(Sigma)
             Filed_corr = (795774.7154594767 * mRelucX) / 1000.0
-            mHc = (Math.Abs((relucx1 - MagB) * Filed_corr))
+            mHc = (Math.Abs((BAlongMag - MagB) * Filed_corr))
         Else
             mHc = 0
         End If
